@@ -1,0 +1,4 @@
+Partial Class frmEsploraGestionaleTarsu
+    Inherits TaresForm
+
+End Class
