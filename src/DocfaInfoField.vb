@@ -252,7 +252,7 @@ Public Class DocfaInfoField
     ''' <summary>
     ''' By default leading zeros are stripped and RimuoviZeroLunghezzaMin is -1.
     ''' </summary>
-    Public Sub New(ByVal pNome As String, ByVal pTipo As Tipo, ByVal pInizioCampo As Integer, ByVal pLunghezza As Integer, Optional ByVal pRimuoviZeroIniziali As Boolean = True, Optional ByVal pRimuoviZeroLunghezzaMin As Integer = -1)
+    Public Sub New(ByVal pNome As String, ByVal pTipo As Tipo, ByVal pInizioCampo As Integer, Optional ByVal pLunghezza As Integer = -1, Optional ByVal pRimuoviZeroIniziali As Boolean = True, Optional ByVal pRimuoviZeroLunghezzaMin As Integer = -1)
         Me.Nome = pNome
         Me.TipoDato = pTipo
         Me.InizioCampo = pInizioCampo

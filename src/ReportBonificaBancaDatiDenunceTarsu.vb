@@ -5,7 +5,6 @@ Partial Public Class ReportBonificaBancaDatiDenunceTarsu
     'pubblica la connessione da utilizzare per l'intera oggetto della classe...se non viene lavorata nulla se non e' nothing
     Private mConnessioneUtilizzare As System.Data.Common.DbConnection
 
-    Private Const PERCENTUALE_SUPERFICIE_TASSARE As Double = 80
 
     Private mElaborazione1Annullata As Boolean
     Private mElaborazioneNumeroErrori As Integer

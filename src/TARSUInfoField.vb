@@ -190,9 +190,9 @@ Public Class TARSUInfoField
         End If
 
         If (confronto) Then
-          Return Tares.DB.fDateCmp(res)
+          Return Dichiarazioni.DB.fDateCmp(res)
         Else
-          Return Tares.DB.fDate(res)
+          Return Dichiarazioni.DB.fDate(res)
         End If
 
       Case Tipo.DataGGMMAAAA
@@ -210,9 +210,9 @@ Public Class TARSUInfoField
         End If
 
         If (confronto) Then
-          Return Tares.DB.fDateCmp(res)
+          Return Dichiarazioni.DB.fDateCmp(res)
         Else
-          Return Tares.DB.fDate(res)
+          Return Dichiarazioni.DB.fDate(res)
         End If
 
 
@@ -230,9 +230,9 @@ Public Class TARSUInfoField
         End If
 
         If (confronto) Then
-          Return Tares.DB.fDateCmp(res)
+          Return Dichiarazioni.DB.fDateCmp(res)
         Else
-          Return Tares.DB.fDate(res)
+          Return Dichiarazioni.DB.fDate(res)
         End If
 
 
@@ -330,9 +330,9 @@ Public Class TARSUInfoField
           res = giorno & "/" & mese & "/" & anno
         End If
         If (confronto) Then
-          Return Tares.DB.fDateCmp(res)
+          Return Dichiarazioni.DB.fDateCmp(res)
         Else
-          Return Tares.DB.fDate(res)
+          Return Dichiarazioni.DB.fDate(res)
         End If
 
       Case Tipo.DataGGMMAAAA
@@ -348,9 +348,9 @@ Public Class TARSUInfoField
         End If
 
         If (confronto) Then
-          Return Tares.DB.fDateCmp(res)
+          Return Dichiarazioni.DB.fDateCmp(res)
         Else
-          Return Tares.DB.fDate(res)
+          Return Dichiarazioni.DB.fDate(res)
         End If
 
       Case Tipo.Numerico
@@ -478,9 +478,9 @@ Public Class TARSUInfoField
 
         End If
         If (confronto) Then
-          Return Tares.DB.fDateCmp(valore)
+          Return Dichiarazioni.DB.fDateCmp(valore)
         Else
-          Return Tares.DB.fDate(valore)
+          Return Dichiarazioni.DB.fDate(valore)
         End If
 
       Case Tipo.DataAAAAMMGG
@@ -496,9 +496,9 @@ Public Class TARSUInfoField
 
         End If
         If (confronto) Then
-          Return Tares.DB.fDateCmp(valore)
+          Return Dichiarazioni.DB.fDateCmp(valore)
         Else
-          Return Tares.DB.fDate(valore)
+          Return Dichiarazioni.DB.fDate(valore)
         End If
 
       Case Tipo.DataGGMMAAAA
@@ -516,9 +516,9 @@ Public Class TARSUInfoField
           valore = giorno & "/" & mese & "/" & anno
         End If
         If (confronto) Then
-          Return Tares.DB.fDateCmp(valore)
+          Return Dichiarazioni.DB.fDateCmp(valore)
         Else
-          Return Tares.DB.fDate(valore)
+          Return Dichiarazioni.DB.fDate(valore)
         End If
 
 

@@ -120,6 +120,15 @@ Public Class frmLogin
         primospostamento = True
     End Sub
 
+    Private Sub frmLogin_MouseMove(sender As System.Object, e As System.Windows.Forms.MouseEventArgs)
+        If Not cliccato Then Exit Sub
+        If primospostamento Then
+            offsetControllo = New Point(Cursor.Position.X - Me.Left, Cursor.Position.Y - Me.Top)
+            primospostamento = False
+        End If
+        Me.Location = New Point(Cursor.Position.X - offsetControllo.X, Cursor.Position.Y - offsetControllo.Y)
+    End Sub
+
     Private Sub txtPassword_KeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs)
         If e.KeyData = Keys.Enter Then
             btnLogIn_Click(sender, e)

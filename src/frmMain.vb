@@ -70,6 +70,7 @@ Public Class frmMain
     Public Sub EseguiAggiornamentiVersione()
         Try
             AggiornamentiVersione.Applica()
+            AggiornamentiVersione.ApplicaPrimaLogin()
         Catch ex As Exception
             MessageBox.Show("La procedura di applicazione degli aggiornamenti non è riuscita, il software verrà chiuso, dettagli:" & ex.Message)
             Application.Exit()
@@ -291,6 +292,24 @@ Public Class frmMain
             Me.BringToFront()
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' Receives the action that a linked product started this program with (/C_ command,
+    ''' /A_ parameters separated by |) and hands it to the matching EvadiRuolo_CMD_*.
+    ''' </summary>
+    Private Sub bckComandi_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+        Dim comando As String = ProductLink.GetParams("/C_")
+        If comando Is Nothing Then Exit Sub
+        Dim par As String = ProductLink.GetParams("/A_")
+        Select Case comando.ToUpper
+            Case "APRI"
+                AvviaThread(AddressOf EvadiRuolo_CMD_APRI, par)
+            Case "ESPLORADATI_CF"
+                AvviaThread(AddressOf EvadiRuolo_CMD_ESPLORA_DATI_CF, par)
+            Case "ESPLORADATI_DENOMINAZIONE"
+                AvviaThread(AddressOf EvadiRuolo_CMD_ESPLORA_DATI_DENOMINAZIONE, par)
+        End Select
     End Sub
 
     Public Sub AvviaThread(ByRef del As ParameterizedThreadStart, ByVal par As Object)

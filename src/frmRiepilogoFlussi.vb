@@ -17,7 +17,7 @@ Public Class frmRiepilogoFlussi
             lblCatastoNumeroFlussiImportati.Text = grdCatastoRiepilogoFlussi.Rows.Count.ToString()
 
             'Carico flussi dei dati metrici
-            Dim imp As New TarsuImport()
+            Dim imp As New Tarsu()
             Fn.GrigliaRiempi(grdIDatiMetriciFlusso, imp.OttieniRiepilogoFlussi())
             lblDatiMetriciNumeroFlussiImportati.Text = grdIDatiMetriciFlusso.Rows.Count.ToString()
 
@@ -146,7 +146,7 @@ Public Class frmRiepilogoFlussi
 
     Private Sub btnImmobiliFantasmaEliminaFlusso_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDatiMetriciEliminaFlusso.Click
         If grdIDatiMetriciFlusso.SelectedRows.Count > 0 AndAlso MessageBox.Show("Eliminare il flusso/i selezionati?", "Attenzione", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
-            Dim imp As New TarsuImport()
+            Dim imp As New Tarsu()
 
             For Each d As DataGridViewRow In grdIDatiMetriciFlusso.SelectedRows
                 imp.EliminaFlusso(d.Cells("IDImport").Value.ToString())

@@ -1,0 +1,1 @@
+-- Catasto database (Dichiarazioni.DBCatasto, product Catasto).

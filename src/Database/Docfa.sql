@@ -1,0 +1,1 @@
+-- Docfa database (Dichiarazioni.DBDocfa, product Docfa).

@@ -1,0 +1,1 @@
+-- Gallarex database (Dichiarazioni.DBGallarex, product Gallarex).

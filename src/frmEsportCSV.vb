@@ -1,0 +1,6 @@
+Public Class frmEsportCSV
+    Inherits TaresForm
+
+    Public Property DatiExport As DataGridView
+
+End Class

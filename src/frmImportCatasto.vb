@@ -1,0 +1,4 @@
+Public Class frmImportCatasto
+    Inherits TaresForm
+
+End Class

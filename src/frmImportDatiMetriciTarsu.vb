@@ -1,0 +1,4 @@
+Public Class frmImportDatiMetriciTarsu
+    Inherits TaresForm
+
+End Class

@@ -1,0 +1,4 @@
+Public Class frmInfo
+    Inherits TaresForm
+
+End Class

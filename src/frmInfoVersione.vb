@@ -1,0 +1,4 @@
+Public Class frmInfoVersione
+    Inherits TaresForm
+
+End Class

@@ -1,0 +1,4 @@
+Public Class frmModificaPassword
+    Inherits TaresForm
+
+End Class
