@@ -273,11 +273,35 @@ Public Class frmMain
 
     Public Sub EvadiRuolo_CMD_ESPLORA_DATI_CF(ByVal par As Object)
 
+        If Me.InvokeRequired Then
+            Me.Invoke(New ParameterizedThreadStart(AddressOf EvadiRuolo_CMD_ESPLORA_DATI_CF), par)
+        Else
+            Dim frm As frmEsploraGestionaleTarsu = ApriEsploraDati()
+            frm.txtRIFiltroCodFiscale.Text = par
+            frm.btnRICerca.PerformClick()
+        End If
+
     End Sub
 
     Public Sub EvadiRuolo_CMD_ESPLORA_DATI_DENOMINAZIONE(ByVal par As Object)
 
+        If Me.InvokeRequired Then
+            Me.Invoke(New ParameterizedThreadStart(AddressOf EvadiRuolo_CMD_ESPLORA_DATI_DENOMINAZIONE), par)
+        Else
+            Dim frm As frmEsploraGestionaleTarsu = ApriEsploraDati()
+            frm.txtRIFiltroDenominazione.Text = par
+            frm.btnRICerca.PerformClick()
+        End If
+
     End Sub
+
+    ''' <summary>Opens the data explorer owned by this window, closing one already open.</summary>
+    Private Function ApriEsploraDati() As frmEsploraGestionaleTarsu
+        Dim frm As New frmEsploraGestionaleTarsu
+        ChiudiFormFiglio(frm)
+        frm.Show(Me)
+        Return frm
+    End Function
 
 #End Region
 
@@ -296,13 +320,17 @@ Public Class frmMain
 
     ''' <summary>
     ''' Receives the action that a linked product started this program with (/C_ command,
-    ''' /A_ parameters separated by |) and hands it to the matching EvadiRuolo_CMD_*.
+    ''' /A_ parameters separated by |).
     ''' </summary>
     Private Sub bckComandi_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
-        Dim comando As String = ProductLink.GetParams("/C_")
-        If comando Is Nothing Then Exit Sub
-        Dim par As String = ProductLink.GetParams("/A_")
-        Select Case comando.ToUpper
+        EvadiComando(ProductLink.GetParams("/C_"), ProductLink.GetParams("/A_"))
+    End Sub
+
+    ''' <summary>
+    ''' Hands a command to the matching EvadiRuolo_CMD_*; with no command nothing happens.
+    ''' </summary>
+    Public Sub EvadiComando(ByVal comando As String, ByVal par As String)
+        Select Case If(comando, "").ToUpper
             Case "APRI"
                 AvviaThread(AddressOf EvadiRuolo_CMD_APRI, par)
             Case "ESPLORADATI_CF"

@@ -19,7 +19,7 @@ Public Module Ambiente
         For Each prodotto In {"Tarsu", "Catasto", "Docfa", "Gallarex"}
             ini.Add("Connessione." & prodotto & "=" & CreaDatabase(prodotto))
         Next
-        If altreImpostazioni <> "" Then ini.AddRange(altreImpostazioni.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries))
+        If altreImpostazioni <> "" Then ini.AddRange(altreImpostazioni.Replace("{cartella}", Cartella).Split({vbLf}, StringSplitOptions.RemoveEmptyEntries))
         File.WriteAllLines(LicenseManager.ProductConfiguration.NomeFile, ini)
         LicenseManager.ProductConfiguration.Init()
         Dichiarazioni.InizializzaConnessioneDatabase()

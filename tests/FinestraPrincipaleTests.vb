@@ -1,0 +1,57 @@
+Public Class FinestraPrincipaleTests
+
+    <Fact>
+    Public Sub CambioPasswordAccettatoERifiutato()
+        Ambiente.Prepara()
+        ControllaUsername("admin", "admin")
+        Using frm As New frmModificaPassword
+            Assert.NotEqual("", frm.ModificaPassword("sbagliata", "nuova", "nuova"))
+            Assert.NotEqual("", frm.ModificaPassword("admin", "nuova", "diversa"))
+            Assert.True(ControllaUsername("admin", "admin"))
+            Assert.Equal("", frm.ModificaPassword("admin", "nuova", "nuova"))
+        End Using
+        Assert.False(ControllaUsername("admin", "admin"))
+        Assert.True(ControllaUsername("admin", "nuova"))
+    End Sub
+
+    <Fact>
+    Public Sub CambioLicenzaSpostaLeConnessioni()
+        Dim cartella = Ambiente.Prepara("Licenza=Primo|{cartella}/Tares.db" & vbLf & "Licenza=Secondo|{cartella}/Secondo.db")
+        Dim secondo = Path.Combine(cartella, "Secondo.db")
+        File.Copy(Path.Combine(cartella, "Tares.db"), secondo)
+        Using frm As New frmMain
+            frm.InizializzaLicenzeComuni()
+            Assert.Equal(2, frm.tlsiLicenza.DropDownItems.Count)
+            Assert.True(CType(frm.tlsiLicenza.DropDownItems(0), ToolStripMenuItem).Checked)
+            frm.tlsiLicenza.DropDownItems(1).PerformClick()
+            Assert.Equal(Path.GetFullPath(secondo), Dichiarazioni.DB.NomeDataBase)
+            Assert.True(CType(frm.tlsiLicenza.DropDownItems(1), ToolStripMenuItem).Checked)
+            Assert.False(CType(frm.tlsiLicenza.DropDownItems(0), ToolStripMenuItem).Checked)
+            Assert.Contains("SECONDO", frm.lblLicenzaSelezionata.Text)
+        End Using
+        ' The upgrade ran on the newly chosen database.
+        Assert.Equal(1, Ambiente.Leggi("Secondo", "SELECT * FROM DatabaseInfo").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ComandoEsploraDatiApreLaRicercaGiaFatta()
+        Ambiente.Prepara()
+        Using frm As New frmMain
+            Dim h = frm.Handle
+            frm.EvadiComando("EsploraDati_CF", "RSSMRA80A01H501U")
+            Dim fine = Date.Now.AddSeconds(20)
+            While frm.OwnedForms.Length = 0 AndAlso Date.Now < fine
+                Application.DoEvents()
+            End While
+            Dim esplora = Assert.IsType(Of frmEsploraGestionaleTarsu)(frm.OwnedForms.Single)
+            Assert.Equal("RSSMRA80A01H501U", esplora.txtRIFiltroCodFiscale.Text)
+            ' An unknown or missing command opens nothing.
+            frm.EvadiComando(Nothing, Nothing)
+            frm.EvadiComando("ALTRO", "x")
+            Application.DoEvents()
+            Assert.Single(frm.OwnedForms)
+            esplora.Close()
+        End Using
+    End Sub
+
+End Class
