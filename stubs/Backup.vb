@@ -30,7 +30,7 @@ Namespace Backup
                                              MessageBox.Show(ex.Message, "Backup", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                          End Try
                                      End Sub
-            Controls.AddRange({New Label With {.Text = "Cartella di destinazione:", .Left = 12, .Top = 10, .Width = 300}, txtCartella, sfoglia, btnEsegui})
+            Controls.AddRange({New Label With {.Text = "Cartella di destinazione:", .Left = 12, .Top = 8, .Width = 300, .Height = 18}, txtCartella, sfoglia, btnEsegui})
         End Sub
 
         Public Sub Init(ByVal tipo As LicenseManager.ProductInfo.ProductType)
