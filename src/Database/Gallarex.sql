@@ -1,1 +1,26 @@
 -- Gallarex database (Dichiarazioni.DBGallarex, product Gallarex).
+-- Inheritances (successioni*) and leases (locazioni*) with their lookups and comuni, as the reports read them (issue 8).
+CREATE TABLE comuni (codice_catastale VARCHAR(4) PRIMARY KEY, comune VARCHAR(100), provincia VARCHAR(2));
+
+CREATE TABLE successionidefunti (IDDefunto INTEGER PRIMARY KEY, Anno VARCHAR(4), Ufficio VARCHAR(10), Volume VARCHAR(10), Numero VARCHAR(10), Sottonumero VARCHAR(10), DataApertura DATE, TipoDichiarazione INTEGER, CFDefunto VARCHAR(16), CognomeDefunto VARCHAR(100), NomeDefunto VARCHAR(100), SessoDefunto VARCHAR(1), LuogoNascitaDefunto VARCHAR(100), ProvinciaNascitaDefunto VARCHAR(2), DataNascitaDefunto DATE, IndirizzoResidenzaDefunto VARCHAR(255), CittaResidenzaDefunto VARCHAR(100), ProvinciaResidenzaDefunto VARCHAR(2), Comune VARCHAR(4));
+CREATE TABLE successionieredi (IDErede INTEGER PRIMARY KEY, fIDSuccessione INTEGER, fIDDefunto INTEGER, ProgressivoErede INTEGER, fIDSuccessioneCategoria INTEGER, CFErede VARCHAR(16), Denominazione VARCHAR(255), Sesso VARCHAR(1), CittaNascita VARCHAR(100), ProvinciaNascita VARCHAR(2), DataNascita DATE, Indirizzo VARCHAR(255), CittaResidenza VARCHAR(100), ProvinciaResidenza VARCHAR(2));
+CREATE TABLE successioniimmobili (IDImmobile INTEGER PRIMARY KEY, fIDSuccessione INTEGER, fIDDefunto INTEGER, ProgressivoImmobile INTEGER, IndirizzoImmobile VARCHAR(255), Comune VARCHAR(4), fIDCodiceDirittoTrasferito INTEGER, ProgressivoParticella INTEGER, Catasto VARCHAR(1), fIDTipoDatiCatastali INTEGER, Sezione VARCHAR(10), Foglio VARCHAR(10), Particella1 VARCHAR(10), Particella2 VARCHAR(10), Subalterno1 VARCHAR(10), Subalterno2 VARCHAR(10), Denuncia1 VARCHAR(10), Denuncia2 VARCHAR(10), AnnoDenuncia VARCHAR(4), fIDTipoNatura INTEGER, SuperficieEttari REAL, SuperficieMq REAL, Vani REAL, QuotaDefuntoNumeratore REAL, QuotaDefuntoDenominatore REAL);
+CREATE TABLE successionidevoluzioni (fIDSuccessione INTEGER, fIDDefunto INTEGER, ProgressivoErede INTEGER, ProgressivoImmobile INTEGER, Comune VARCHAR(4), QuotaDevoluzioneNumeratore REAL, QuotaDevoluzioneDenominatore REAL, AgevolazionePrimaCasa VARCHAR(1));
+CREATE TABLE successionitipodaticatastali (IDTipoDatiCatastali INTEGER PRIMARY KEY, DescrizioneTipoDatiCatastali VARCHAR(100));
+CREATE TABLE successionidiritti (IDDiritto INTEGER PRIMARY KEY, DescrizioneDiritto VARCHAR(100));
+CREATE TABLE successionitipidichiarazioni (IDTipoDichiarazione INTEGER PRIMARY KEY, DescrizioneTipoDichiarazione VARCHAR(100));
+CREATE TABLE successionieredicategorie (IDCategoria INTEGER PRIMARY KEY, Descrizione VARCHAR(100));
+
+CREATE TABLE locazioniimport (IDImport INTEGER PRIMARY KEY, fIDLocazioniTipoImport INTEGER, DataFile DATE);
+CREATE TABLE locazionicontrattitelematicidati (IDDati INTEGER PRIMARY KEY, fIDImport INTEGER, Ufficio VARCHAR(10), Anno INTEGER, Serie VARCHAR(5), Numero INTEGER, SottoNumero INTEGER, ProgressivoNegozio INTEGER, CodiceNegozio VARCHAR(10), Comune VARCHAR(4), Indirizzo VARCHAR(255), CodiceOggetto VARCHAR(10), TipoCanone VARCHAR(10), Importocanone REAL, DataRegistrazione DATE, DataStipula DATE, DataInizio DATE, DataFine DATE);
+CREATE TABLE locazionicontrattitelematicisoggetti (fIDDati INTEGER, Anno INTEGER, Serie VARCHAR(5), Numero INTEGER, TipoSoggetto VARCHAR(1), ProgressivoSoggetto INTEGER, CodiceFiscale VARCHAR(16), Sesso VARCHAR(1), CittaNascita VARCHAR(100), ProvinciaNascita VARCHAR(2), DataNascita DATE, CittaResidenza VARCHAR(100), ProvinciaResidenza VARCHAR(2), IndirizzoResidenza VARCHAR(255), Civico VARCHAR(10), DataSubentro DATE, DataCessione DATE);
+CREATE TABLE locazionicontrattitelematiciimmobili (fIDDati INTEGER, SezioneUrbana VARCHAR(10), Foglio VARCHAR(10), Particella VARCHAR(10), Subalterno VARCHAR(10), Indirizzo VARCHAR(255));
+CREATE TABLE locazionicontrattitelematicinegozi (CodiceNegozio VARCHAR(10) PRIMARY KEY, DescrizioneNegozio VARCHAR(255));
+CREATE TABLE locazionivariazionicontrattitelematicidati (IDDati INTEGER PRIMARY KEY, fIDImport INTEGER, Anno INTEGER, Serie VARCHAR(5), Numero INTEGER, Comune VARCHAR(4), Indirizzo VARCHAR(255));
+CREATE TABLE locazionivariazionicontrattitelematicisoggetti (fIDDati INTEGER, fIDImport INTEGER, Anno INTEGER, Serie VARCHAR(5), Numero INTEGER, TipoSoggetto VARCHAR(1), ProgressivoSoggetto INTEGER, CodiceFiscale VARCHAR(16), CittaResidenza VARCHAR(100), ProvinciaResidenza VARCHAR(2), IndirizzoResidenza VARCHAR(255), Civico VARCHAR(10));
+CREATE TABLE locazioniattimanualidati (IDDati INTEGER PRIMARY KEY, fIDImport INTEGER, Ufficio VARCHAR(10), Anno INTEGER, Serie VARCHAR(5), Numero INTEGER, CodiceNegozio VARCHAR(10), Importocanone REAL, DataRegistrazione DATE, DataStipula DATE, DataInizio DATE, DataFine DATE);
+CREATE TABLE locazioniattimanualisoggetti (fIDImport INTEGER, fIDDati INTEGER, TipoSoggetto VARCHAR(1), ProgressivoSoggetto INTEGER, CodiceFiscale VARCHAR(16), DataSubentro DATE, DataCessione DATE);
+CREATE TABLE locazioniattimanualinegozi (CodiceNegozio VARCHAR(10) PRIMARY KEY, DescrizioneNegozio VARCHAR(255));
+CREATE TABLE locazionitipisoggetti (CodiceSoggetto VARCHAR(1) PRIMARY KEY, DescrizioneTipoSoggetto VARCHAR(100));
+CREATE TABLE locazionitipicanoni (CodiceCanone VARCHAR(10) PRIMARY KEY, Descrizione VARCHAR(100));
+CREATE TABLE locazionioggetti (CodiceOggetto VARCHAR(10) PRIMARY KEY, DescrizioneOggetto VARCHAR(255));
