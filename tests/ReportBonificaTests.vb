@@ -13,16 +13,17 @@ INSERT INTO ENT_TARSUAnagraficheContribuenti (CodiceContribuente, CodiceFiscale,
  (1, 'RSSMRA70A01F205X', '', 'ROSSI', 'MARIO', '', 'VIA ROMA', '1'), (2, 'BNCLGU60B02F205Y', '', 'BIANCHI', 'LUIGI', '', 'VIA ROMA', '2'),
  (3, 'VRDNNA80C43F205Z', '', 'VERDI', 'ANNA', '', 'VIA PO', '3'), (4, 'NRECRL75D04F205W', '', 'NERI', 'CARLO', '', 'VIA PO', '4'),
  (5, 'GLLPLA85E45F205V', '', 'GIALLI', 'PAOLA', '', 'VIA MILANO', '5'), (6, NULL, '01234567890', '', '', 'BLU SRL', 'VIA DANTE', '6'),
- (7, 'VLIMRC70A01F205T', '', 'VIOLA', 'MARCO', '', 'VIA VERDI', '7');
+ (7, 'VLIMRC70A01F205T', '', 'VIOLA', 'MARCO', '', 'VIA VERDI', '7'), (8, 'RNCGNN65A01F205Q', '', 'ARANCIO', 'GIANNI', '', 'VIA PO', '8');
 INSERT INTO ENT_TARSUDenunce (AnnoDenuncia, NumeroDenuncia, CodiceContribuenteTARSU, CodiceOggetto, DataDenuncia, DataFineDenuncia, SuperficieDichiarata) VALUES
  (2020, 1, 1, 1, '2020-01-10', NULL, 120), (2020, 2, 2, 1, '2020-01-10', NULL, 60), (2020, 3, 3, 1, '2020-01-10', NULL, 80),
  (2020, 4, 4, 1, '2020-01-10', NULL, 50), (2020, 5, 5, 1, '2020-01-10', NULL, 70), (2020, 5, 5, 2, '2020-01-10', NULL, 15),
- (2020, 6, 6, 1, '2020-01-10', NULL, 200), (2020, 7, 7, 1, '2020-01-10', NULL, 90);
+ (2020, 6, 6, 1, '2020-01-10', NULL, 200), (2020, 7, 7, 1, '2020-01-10', NULL, 90), (2018, 8, 8, 1, '2018-01-10', '2019-12-31', 40);
 INSERT INTO ENT_TARSUOggetti (AnnoDichiarazione, NumeroDichiarazione, CodiceContribuente, CodiceOggetto, DescrizioneVia, NumeroCivico, SezioneCatastale, FoglioCatastale, NumeroMappaleCatastale, SubalternoCatastale, CodiceCategoriaCatastale) VALUES
  (2020, 1, 1, 1, 'VIA ROMA', '1', NULL, '1', '10', '1', 'A02'), (2020, 2, 2, 1, 'VIA ROMA', '2', NULL, '1', '11', '1', 'A02'),
  (2020, 3, 3, 1, 'VIA PO', '3', NULL, '1', '12', '2', 'A03'), (2020, 4, 4, 1, 'VIA PO', '4', NULL, '2', '20', '3', 'C02'),
  (2020, 5, 5, 1, 'VIA MILANO', '5', NULL, '3', '30', '4', 'A02'), (2020, 5, 5, 2, 'VIA MILANO', '5', NULL, '3', '31', NULL, 'C06'),
- (2020, 6, 6, 1, 'VIA DANTE', '6', NULL, '5', '50', '', 'C01'), (2020, 7, 7, 1, 'VIA VERDI', '7', NULL, '6', '60', NULL, 'A03');"
+ (2020, 6, 6, 1, 'VIA DANTE', '6', NULL, '5', '50', '', 'C01'), (2020, 7, 7, 1, 'VIA VERDI', '7', NULL, '6', '60', NULL, 'A03'),
+ (2018, 8, 8, 1, 'VIA PO', '8', NULL, '1', '13', '1', 'A02');"
 
     Private Const DatiTarsu As String = "
 INSERT INTO Identificativo (IDImport, Uiu_Id, SezUrb, Foglio, Numero, Sub) VALUES
@@ -158,7 +159,8 @@ INSERT INTO locazioniattimanualisoggetti (fIDImport, fIDDati, TipoSoggetto, Prog
         Dim cartella = PreparaDati()
         Dim file = Path.Combine(cartella, "bonifica.csv")
         Dim elab As New ReportBonificaBancaDatiDenunceTarsu
-        elab.Elaborazione1Avvia("", "", "", False, "", "2", 0, True, False, "0", file)
+        ' Only active declarations (DataFineDenuncia>Now()): the one ended in 2019 is left out.
+        elab.Elaborazione1Avvia("", "", "", True, "", "2", 0, True, False, "0", file)
 
         Assert.Equal(5, elab.Elaborazione1NumeroRecordElaborare)
         Assert.Equal(0, elab.Elaborazione1NumeroErrori)
