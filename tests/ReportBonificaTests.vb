@@ -227,7 +227,7 @@ INSERT INTO locazioniattimanualisoggetti (fIDImport, fIDDati, TipoSoggetto, Prog
         Dim elab As New ReportBonificaBancaDatiDenunceTarsu
         elab.Elaborazione1Avvia("", "", "", False, "'ççççççç'", "2", 0, True, False, "0", file)
         Assert.Equal(0, elab.Elaborazione1NumeroRecordElaborare)
-        Assert.Equal(0, New FileInfo(Path.Combine(cartella, "vuoto_E1_Rep5_NonTrovatoDatiMetrici.csv")).Length)
+        Assert.Empty(IO.File.ReadAllLines(Path.Combine(cartella, "vuoto_E1_Rep5_NonTrovatoDatiMetrici.csv")))
         elab.Elaborazione2Avvia(False, "'ççççççç'", "2", 0, True, False, file)
         Assert.Equal(0, elab.Elaborazione2NumeroRecordElaborare)
 
@@ -239,7 +239,7 @@ INSERT INTO locazioniattimanualisoggetti (fIDImport, fIDDati, TipoSoggetto, Prog
         Assert.True(elab.Elaborazione1Annullata)
         Assert.Equal(1, elab.Elaborazione1ProgressoCorrente)
         Assert.Single(Righe(Path.Combine(cartella, "annullato_E1_Rep2_DenunceSupDatiMetrici.csv"), "D", "DTIMMSOG"))
-        Assert.Equal(0, New FileInfo(Path.Combine(cartella, "annullato_E1_Rep3_DenunceInfDatiMetrici.csv")).Length)
+        Assert.Empty(IO.File.ReadAllLines(Path.Combine(cartella, "annullato_E1_Rep3_DenunceInfDatiMetrici.csv")))
         elab.Elaborazione2Avvia(False, "", "2", 0, True, False, file)
         Assert.True(elab.Elaborazione2Annullata)
         Assert.Equal(1, elab.Elaborazione2ProgressoCorrente)
