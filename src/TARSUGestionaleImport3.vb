@@ -307,7 +307,8 @@ Public Class TARSUGestionaleImport3
             ' example "123456789" becomes "00123456789". Blank values and 16-character personal
             ' codes are not padded.
             If codiceFiscale.Trim.Length > 0 And codiceFiscale.Trim.Length < 11 Then codiceFiscale = codiceFiscale.PadLeft(11, "0"c)
-            partitaIva = OttieniValore(recordInt.Item(""))
+            ' A company (NaturaGiuridica 2) has its VAT number in the fiscal-code field.
+            partitaIva = If(OttieniValore(recordInt.Item(RECORD_N2_TIPO_PERSONA_CAMPO)) = "2", codiceFiscale, "")
             If partitaIva.Trim.Length > 0 And partitaIva.Trim.Length < 11 Then partitaIva = partitaIva.PadLeft(11, "0"c)
             sesso = OttieniValore(recordInt.Item("Sesso"))
             dataNascita = OttieniValore(recordInt.Item("DataNascita"))

@@ -60,7 +60,7 @@ Public Class frmSincronizzaDati
 
         'Sincronizzazione Tares-Ruolo
         '-----------------------------
-        If ProductConnection.ProductConnectionIsValid(LicenseManager.ProductInfo.ProductType.Tares) = True Then
+        If ProductConnection.ProductConnectionIsValid(LicenseManager.ProductInfo.ProductType.Tarsu) = True Then
             lblTarsuConnesso.Visible = True
             lblTarsuNonConnesso.Visible = False
         Else

@@ -124,6 +124,8 @@ Namespace Orm.Data
                 End If
                 Dim nome As String = rd.GetName(i)
                 If String.IsNullOrEmpty(nome) Then nome = "Expr" & i
+                ' SQLite 3.40 names a column of a parenthesised join "Nome:1": the suffix is dropped.
+                nome = System.Text.RegularExpressions.Regex.Replace(nome, ":\d+$", "")
                 Dim nomeUnico As String = nome, k As Integer = 0
                 While dt.Columns.Contains(nomeUnico)
                     k += 1
