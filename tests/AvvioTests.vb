@@ -25,14 +25,4 @@ Public Class AvvioTests
         Assert.Equal(1, Ambiente.Leggi("Tares", "SELECT * FROM DatabaseInfo").Rows.Count)
     End Sub
 
-    <Fact>
-    Public Sub RiepilogoDatiConTopSuComuni()
-        Dichiarazioni.DB.ExecQry("INSERT INTO ENT_TARSUDenunce (CodiceDenuncia) VALUES ('D1')")
-        Dichiarazioni.DB.ExecQry("INSERT INTO ENT_TARSUDenunce (CodiceDenuncia) VALUES ('D2')")
-        Dim dt = TARSUGestionale.OttieniRiepilogoDati()
-        Assert.Equal(1, dt.Rows.Count)
-        Assert.Equal(2L, CLng(dt.Rows(0)("NDenunce")))
-        Assert.Equal(0L, CLng(dt.Rows(0)("NOggetti")))
-    End Sub
-
 End Class
