@@ -146,7 +146,7 @@ Public Class Catasto
         Tracciato_TerrenoPorzioni.Add(New CatastoInfoField("PorzioneClasse", CatastoInfoField.Tipo.Alfanumerico, 8, 0, True))
         Tracciato_TerrenoPorzioni.Add(New CatastoInfoField("PortzioneEttari", CatastoInfoField.Tipo.Numerico, 9, 0, True))
         Tracciato_TerrenoPorzioni.Add(New CatastoInfoField("PorzioneAre", CatastoInfoField.Tipo.Numerico, 10, 0, True))
-        Tracciato_TerrenoPorzioni.Add(New CatastoInfoField("PorzioneCentiare", CatastoInfoField.Tipo.Numerico, 10, 0, True))
+        Tracciato_TerrenoPorzioni.Add(New CatastoInfoField("PorzioneCentiare", CatastoInfoField.Tipo.Numerico, 11, 0, True))
 
         'fabbricati dati-----------------------------------------
         Tracciato_FabbricatiDati = New List(Of CatastoInfoField)

@@ -137,9 +137,10 @@ Public Class DocfaInfoField
                 If RimuoviZeroIniziali Then
                     val = Fn.RimuoviZeroIniziale(val, RimuoviZeroLunghezzaMin)
                 End If
-                ' Anything that fails IsLong is passed to fNum as "".
-                If Not Fn.IsLong(val) And Not val = "" Then val = ""
+                ' The decimal comma becomes a point first; anything that fails isDouble is passed
+                ' to fNum as "".
                 val = val.Replace(",", ".")
+                If Not Fn.isDouble(val) And Not val = "" Then val = ""
                 Return Dichiarazioni.DB.fNum(val)
             Case Tipo.NumericoIIIIIIID
                 If RimuoviZeroIniziali Then
@@ -226,8 +227,8 @@ Public Class DocfaInfoField
                 If RimuoviZeroIniziali Then
                     val = Fn.RimuoviZeroIniziale(val).Trim
                 End If
-                If Not Fn.IsLong(val) And Not val = "" Then val = ""
                 val = val.Replace(",", ".")
+                If Not Fn.isDouble(val) And Not val = "" Then val = ""
                 Return Dichiarazioni.DB.fNum(val)
             Case Tipo.NumericoIIIIIIID
                 ' Leading zeros are stripped here whether or not RimuoviZeroIniziali is set.

@@ -224,10 +224,10 @@ Public Class FMDImport
 
         'la condizione cerca se non ci sono imports con i dati di questo file 
         'fatti con successo
-        sql &= " AND fIDTipoImport=" & DB.fNum("2")
+        sql &= " AND fIDTipoImport=" & DBDocfa.fNum("2")
 
         Dim dt As DataTable = Nothing
-        DB.ExecQry(sql, dt)
+        DBDocfa.ExecQry(sql, dt)
 
         ' Not reached if extraction or the query throws; the next call clears the folder
         ' anyway.
@@ -276,12 +276,12 @@ Public Class FMDImport
     ''' </summary>
     Public Sub EseguiImport(ByVal path As String, ByVal nomeFileIniziale As String)
 
-        Dim conn As System.Data.Common.DbConnection = DB.OttieniConnesione
+        Dim conn As System.Data.Common.DbConnection = DBDocfa.OttieniConnesione
         Dim trans As System.Data.Common.DbTransaction = conn.BeginTransaction
         Try
             RaiseEvent MessaggioImport("Estrazione archivio in corso", nomeFileIniziale, "")
 
-            Dim IDImport As String = DB.ProssimoID("IDImport", "ImportDocfa")
+            Dim IDImport As String = DBDocfa.ProssimoID("IDImport", "ImportDocfa")
 
             Dim dirArchivio As String = LicenseManager.ProductConfiguration.Current.PathFile & "\Archivio\" & IDImport
 
@@ -360,7 +360,7 @@ Public Class FMDImport
             ImportPlanimetrie(nomeFileIniziale, IDImport, conn, trans)
 
             'aggiorno la sincronizzazione a 0 su conn, trans in modo che venga scaricato l'aggiornamento
-            DB.ExecQry("UPDATE Sincronizzazione SET Stato=0", conn, trans)
+            DBDocfa.ExecQry("UPDATE Sincronizzazione SET Stato=0", conn, trans)
 
             trans.Commit()
             trans.Dispose()
@@ -392,7 +392,7 @@ Public Class FMDImport
             sql = "  INSERT INTO ImportDocfa(IDImport,fIDTipoImport"
             ' Type 2 is what ControllaFileNonImportato searches for to detect a repeated
             ' import.
-            sql_values = " VALUES (" & DB.fNum(IDImport) & "," & DB.fNum("2")
+            sql_values = " VALUES (" & DBDocfa.fNum(IDImport) & "," & DBDocfa.fNum("2")
 
             ' Only this file is read with the system ANSI code page; the other readers use the
             ' StreamReader default encoding.
@@ -408,7 +408,7 @@ Public Class FMDImport
                         sql_values &= "," & c.OttieniValoreDB(linea, False)
                     Next
 
-                    DB.ExecQry(sql & ")" & sql_values & ")", conn, trans)
+                    DBDocfa.ExecQry(sql & ")" & sql_values & ")", conn, trans)
 
                 ElseIf i > 2 Then ' schede successive
 
@@ -417,9 +417,9 @@ Public Class FMDImport
                     If linea.StartsWith("Nome documento") And linea.Length > 29 Then
 
                         sql = "IDMessaggio,fIDImport,fIDDocfa,Messaggio"
-                        sql_values = DB.ProssimoID("IDMessaggio", "DocfaMessaggi", conn, trans) & "," & DB.fNum(IDImport) & "," & DB.fStr(linea.Substring(16, 9)) & "," & DB.fStr(linea.Substring(29).Trim)
+                        sql_values = DBDocfa.ProssimoID("IDMessaggio", "DocfaMessaggi", conn, trans) & "," & DBDocfa.fNum(IDImport) & "," & DBDocfa.fStr(linea.Substring(16, 9)) & "," & DBDocfa.fStr(linea.Substring(29).Trim)
 
-                        DB.ExecQry("INSERT INTO DocfaMessaggi(" & sql & ") VALUES (" & sql_values & ")", conn, trans)
+                        DBDocfa.ExecQry("INSERT INTO DocfaMessaggi(" & sql & ") VALUES (" & sql_values & ")", conn, trans)
                     End If
 
 
@@ -458,7 +458,7 @@ Public Class FMDImport
                     'costruzione chiave primaria
                     idImport_fIDDocfa = IDImport & "-"
                     sql = "  INSERT INTO FMDImmobili(IDFMDImmobile                                                                          ,fIDImport"
-                    sql_values = " VALUES (" & DB.fNum(DB.ProssimoID("IDFMDImmobile", "FMDImmobili", conn, trans)) & "," & DB.fNum(IDImport)
+                    sql_values = " VALUES (" & DBDocfa.fNum(DBDocfa.ProssimoID("IDFMDImmobile", "FMDImmobili", conn, trans)) & "," & DBDocfa.fNum(IDImport)
                     'controllo colonna concatenazione fIDDocfa
                     For Each c As DocfaInfoField In Tracciato_CSV
                         ' The formatted value is expected to carry one delimiter character at
@@ -474,13 +474,13 @@ Public Class FMDImport
                             ' fIDImportIDDocfa is added right before fIDDocfa, so both columns
                             ' are written for the same row.
                             sql &= ",fIDImportIDDocfa"
-                            sql_values &= "," & DB.fStr(idImport_fIDDocfa)
+                            sql_values &= "," & DBDocfa.fStr(idImport_fIDDocfa)
                         End If
 
                         sql &= "," & c.Nome
                         sql_values &= "," & c.OttieniValorePosizionaleDB(linea, False, ";")
                     Next
-                    DB.ExecQry(sql & ")" & sql_values & ")", conn, trans)
+                    DBDocfa.ExecQry(sql & ")" & sql_values & ")", conn, trans)
 
                 End If
             End While
@@ -532,9 +532,9 @@ Public Class FMDImport
                 ' Drops the trailing comma left by the loop.
                 sql = sql.Substring(0, sql.Length - 1)
 
-                sql &= " WHERE IDImport=" & DB.fNum(IDImport)
+                sql &= " WHERE IDImport=" & DBDocfa.fNum(IDImport)
 
-                DB.ExecQry(sql, conn, trans)
+                DBDocfa.ExecQry(sql, conn, trans)
 
                 Exit While
             End While
@@ -559,7 +559,7 @@ Public Class FMDImport
                 idImport_fIDDocfa = IDImport & "-"
 
                 sql = "  INSERT INTO FMDDatiCensuari (IDFMDDatiCensuari,fIDImport"
-                sql_values = " VALUES (" & DB.fNum(DB.ProssimoID("IDFMDDatiCensuari", "FMDDatiCensuari", conn, trans)) & "," & DB.fNum(IDImport)
+                sql_values = " VALUES (" & DBDocfa.fNum(DBDocfa.ProssimoID("IDFMDDatiCensuari", "FMDDatiCensuari", conn, trans)) & "," & DBDocfa.fNum(IDImport)
                 'controllo colonna concatenazione fIDDocfa
                 For Each c As DocfaInfoField In Tracciato_DC_DAT
                     If c.Nome = "fIDDocfa" Then
@@ -571,7 +571,7 @@ Public Class FMDImport
                         idImport_fIDDocfa &= el
 
                         sql &= ",fIDImportIDDocfa"
-                        sql_values &= "," & DB.fStr(idImport_fIDDocfa)
+                        sql_values &= "," & DBDocfa.fStr(idImport_fIDDocfa)
                     End If
 
                     sql &= "," & c.Nome
@@ -579,7 +579,7 @@ Public Class FMDImport
                 Next
                 sql = sql & ")" & sql_values & ")"
 
-                DB.ExecQry(sql, conn, trans)
+                DBDocfa.ExecQry(sql, conn, trans)
 
             End While
 
@@ -620,9 +620,9 @@ Public Class FMDImport
 
                 sql = sql.Substring(0, sql.Length - 1)
 
-                sql &= " WHERE IDImport=" & DB.fNum(IDImport)
+                sql &= " WHERE IDImport=" & DBDocfa.fNum(IDImport)
 
-                DB.ExecQry(sql, conn, trans)
+                DBDocfa.ExecQry(sql, conn, trans)
 
                 Exit While
             End While
@@ -648,7 +648,7 @@ Public Class FMDImport
 
                 'costruzione chiave primaria
                 sql = "  INSERT INTO FMDDatiMetrici (IDFMDDatiMetrici,fIDImport"
-                sql_values = " VALUES (" & DB.fNum(DB.ProssimoID("IDFMDDatiMetrici", "FMDDatiMetrici", conn, trans)) & "," & DB.fNum(IDImport)
+                sql_values = " VALUES (" & DBDocfa.fNum(DBDocfa.ProssimoID("IDFMDDatiMetrici", "FMDDatiMetrici", conn, trans)) & "," & DBDocfa.fNum(IDImport)
                 'controllo colonna concatenazione fIDDocfa
                 '009560* (DOCFA.VBDB) 68 campi
                 '009565* 70 campi
@@ -660,7 +660,7 @@ Public Class FMDImport
                         idImport_fIDDocfa &= el
 
                         sql &= ",fIDImportIDDocfa"
-                        sql_values &= "," & DB.fStr(idImport_fIDDocfa)
+                        sql_values &= "," & DBDocfa.fStr(idImport_fIDDocfa)
                     End If
 
                     sql &= "," & c.Nome
@@ -668,7 +668,7 @@ Public Class FMDImport
                 Next
                 sql = sql & ")" & sql_values & ")"
 
-                DB.ExecQry(sql, conn, trans)
+                DBDocfa.ExecQry(sql, conn, trans)
 
             End While
 
@@ -692,7 +692,7 @@ Public Class FMDImport
 
                 'costruzione chiave primaria
                 sql = "  INSERT INTO FMDSchede (IDFMDScheda,fIDImport"
-                sql_values = " VALUES (" & DB.fNum(DB.ProssimoID("IDFMDScheda", "FMDSchede", conn, trans)) & "," & DB.fNum(IDImport)
+                sql_values = " VALUES (" & DBDocfa.fNum(DBDocfa.ProssimoID("IDFMDScheda", "FMDSchede", conn, trans)) & "," & DBDocfa.fNum(IDImport)
                 'controllo colonna concatenazione fIDDocfa
                 For Each c As DocfaInfoField In Tracciato_SC_DAT
                     If c.Nome = "fIDDocfa" Then
@@ -702,7 +702,7 @@ Public Class FMDImport
                         idImport_fIDDocfa &= el
 
                         sql &= ",fIDImportIDDocfa"
-                        sql_values &= "," & DB.fStr(idImport_fIDDocfa)
+                        sql_values &= "," & DBDocfa.fStr(idImport_fIDDocfa)
                     End If
 
                     sql &= "," & c.Nome
@@ -710,7 +710,7 @@ Public Class FMDImport
                 Next
                 sql = sql & ")" & sql_values & ")"
 
-                DB.ExecQry(sql, conn, trans)
+                DBDocfa.ExecQry(sql, conn, trans)
 
             End While
 
