@@ -162,7 +162,8 @@ Namespace Orm.Data
                 Catch
                 End Try
             End If
-            If v Is Nothing Then
+            ' Mono.Data.Sqlite reads a REAL column as Single: the stored double is read again whole.
+            If TypeOf v Is Single OrElse v Is Nothing Then
                 Try
                     v = rd.GetDouble(i)
                 Catch
