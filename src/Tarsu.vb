@@ -340,6 +340,12 @@ Public Class Tarsu
         DBTarsu.ExecQry(qry)
         qry = "DELETE FROM Ubicazione WHERE IDImport=" & DBTarsu.fNum(IDImport)
         DBTarsu.ExecQry(qry)
+        qry = "DELETE FROM DatiNuovi WHERE IDImport=" & DBTarsu.fNum(IDImport)
+        DBTarsu.ExecQry(qry)
+        qry = "DELETE FROM Provvedimento WHERE IDImport=" & DBTarsu.fNum(IDImport)
+        DBTarsu.ExecQry(qry)
+        qry = "DELETE FROM CodiceStradaNazionale WHERE IDImport=" & DBTarsu.fNum(IDImport)
+        DBTarsu.ExecQry(qry)
         qry = "DELETE FROM Uiu WHERE IDImport=" & DBTarsu.fNum(IDImport)
         DBTarsu.ExecQry(qry)
     End Sub
@@ -357,4 +363,85 @@ Public Class Tarsu
         DBTarsu.ExecQry(qry, tbl)
         Return tbl
     End Function
+
+    ''' <summary>
+    ''' The DBTarsu tables of a metric-data supply: each XML element of one of these names goes into
+    ''' the table of the same name.
+    ''' </summary>
+    Public Shared ReadOnly TabelleFlusso As String() = {"DatiRichiesta", "DatiOut", "Uiu", "Identificativo", "Indirizzo", "Ubicazione", "DatiMetrici", "Soggetti", "Pf", "Pnf", "DatiNuovi", "Provvedimento", "CodiceStradaNazionale", "DatiAtto", "Repertorio", "EsitiAgenzia", "EsitiComune", "Quadratura", "Riepilogo"}
+
+    Public Delegate Sub MessaggioImportDelegato(ByVal messaggio As String, ByVal nomeFile As String)
+    Public Event MessaggioImport As MessaggioImportDelegato
+
+    ''' <summary>
+    ''' Imports one supply file under a new IDImport and returns it. DataSet.ReadXml makes one table
+    ''' per element name and links nested elements through the hidden *_Id columns it numbers from
+    ''' 0 (Uiu_Id, Soggetti_Id, Pf_Id ...): they are written as 'IDImport-n', so they stay unique
+    ''' across supplies. Only the columns that the DBTarsu table has are written. Everything goes in
+    ''' one transaction, so a file that cannot be read or written leaves nothing behind.
+    ''' </summary>
+    Public Function EseguiImport(ByVal pathFile As String) As Long
+        Dim nomeFile As String = IO.Path.GetFileName(pathFile)
+        Dim ds As New DataSet
+
+        RaiseEvent MessaggioImport("Lettura file", nomeFile)
+        ds.ReadXml(pathFile)
+        ' The supply is listed and deleted through DatiRichiesta, and its IDImport is taken from it.
+        If Not ds.Tables.Contains("DatiRichiesta") Then Throw New Exception("il file non contiene un flusso dati metrici (DatiRichiesta mancante)")
+
+        Dim conn As System.Data.Common.DbConnection = DBTarsu.OttieniConnesione
+        Dim trans As System.Data.Common.DbTransaction = conn.BeginTransaction
+        Try
+            Dim IDImport As Long = DBTarsu.ProssimoID("IDImport", "DatiRichiesta", conn, trans)
+            For Each tbl As DataTable In ds.Tables
+                If Not TabelleFlusso.Contains(tbl.TableName) Then Continue For
+                RaiseEvent MessaggioImport("tabella " & tbl.TableName & " (" & tbl.Rows.Count & " righe)", nomeFile)
+                ImportaTabella(tbl, IDImport, conn, trans)
+            Next
+            trans.Commit()
+            Return IDImport
+        Catch ex As Exception
+            trans.Rollback()
+            Throw
+        Finally
+            trans.Dispose()
+            conn.Dispose()
+        End Try
+    End Function
+
+    Private Sub ImportaTabella(ByVal tbl As DataTable, ByVal IDImport As Long, ByVal conn As System.Data.Common.DbConnection, ByVal trans As System.Data.Common.DbTransaction)
+        Dim colonneDB As DataTable = Nothing
+        DBTarsu.ExecQry("SELECT * FROM " & tbl.TableName & " WHERE 1=0", colonneDB, conn, trans)
+
+        Dim colonne As New List(Of DataColumn)
+        For Each col As DataColumn In tbl.Columns
+            If colonneDB.Columns.Contains(col.ColumnName) AndAlso col.ColumnName.ToUpper <> "IDIMPORT" Then colonne.Add(col)
+        Next
+
+        Using cmd As System.Data.Common.DbCommand = conn.CreateCommand()
+            cmd.Transaction = trans
+            Dim campi As String = "IDImport"
+            Dim valori As String = "@p0"
+            cmd.Parameters.Add(cmd.CreateParameter())
+            cmd.Parameters(0).ParameterName = "@p0"
+            For i As Integer = 0 To colonne.Count - 1
+                campi &= "," & colonne(i).ColumnName
+                valori &= ",@p" & (i + 1)
+                cmd.Parameters.Add(cmd.CreateParameter())
+                cmd.Parameters(i + 1).ParameterName = "@p" & (i + 1)
+            Next
+            cmd.CommandText = "INSERT INTO " & tbl.TableName & " (" & campi & ") VALUES (" & valori & ")"
+
+            For Each riga As DataRow In tbl.Rows
+                cmd.Parameters(0).Value = IDImport
+                For i As Integer = 0 To colonne.Count - 1
+                    Dim valore As Object = riga(colonne(i))
+                    ' The nesting keys that ReadXml adds are its hidden columns.
+                    If colonne(i).ColumnMapping = MappingType.Hidden AndAlso valore IsNot DBNull.Value Then valore = IDImport & "-" & valore.ToString
+                    cmd.Parameters(i + 1).Value = valore
+                Next
+                cmd.ExecuteNonQuery()
+            Next
+        End Using
+    End Sub
 End Class

@@ -122,7 +122,8 @@ Namespace Orm.Data
                     End Try
                     If tipo Is Nothing OrElse tipo Is GetType(Object) Then tipo = GetType(String)
                 End If
-                Dim nome As String = rd.GetName(i)
+                ' SQLite names a column taken through a parenthesised join on the right ("IDImport:1"); Access names it "IDImport".
+                Dim nome As String = Text.RegularExpressions.Regex.Replace(rd.GetName(i), ":\d+$", "")
                 If String.IsNullOrEmpty(nome) Then nome = "Expr" & i
                 Dim nomeUnico As String = nome, k As Integer = 0
                 While dt.Columns.Contains(nomeUnico)
