@@ -177,6 +177,7 @@ Partial Public Class frmEsploraGestionaleTarsu
             ' This is only reached when every step above succeeds.
             CaricamentoNascondi()
         Catch ex As Exception
+            CaricamentoNascondi()
             MessageBox.Show(ex.Message, "Errore", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub

@@ -47,6 +47,7 @@ Partial Public Class frmEsploraGestionaleTarsu
             Me.IntestatarioSettaGrglia()
             Me.CaricamentoNascondi()
         Catch ex As Exception
+            Me.CaricamentoNascondi()
             MessageBox.Show(ex.Message, "Errore", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub

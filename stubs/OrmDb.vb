@@ -360,6 +360,7 @@ Namespace Orm.Data
             For i As Integer = 0 To t.Count - 1
                 If Uguale(t(i), "RIGHT") AndAlso Tok(t, Avanti(t, i + 1)) = "(" Then t(i) = """RIGHT"""
             Next
+            RiscriviIIfNumerico(t)
             RiscriviUnion(t)
             RiscriviTop(t)
             Return RiscriviAmp(String.Concat(t))
@@ -441,6 +442,18 @@ Namespace Orm.Data
             Next
             Return t.Count - 1
         End Function
+
+        ' IIf(IsNumeric(x),CLng(x),x)='text': Access compares the number with numeric text as numbers;
+        ' the literal gets the same IIf(IsNumeric(..),CLng(..),..), so '0012' matches 12 and 'A' stays 'A'.
+        Private Shared Sub RiscriviIIfNumerico(ByVal t As List(Of String))
+            For i As Integer = 0 To t.Count - 1
+                Dim a As Integer = Avanti(t, i + 1)
+                If Uguale(t(i), "IIF") AndAlso Tok(t, a) = "(" AndAlso Uguale(Tok(t, Avanti(t, a + 1)), "ISNUMERIC") Then
+                    Dim segno As Integer = Avanti(t, Chiusa(t, a) + 1), lit As Integer = Avanti(t, segno + 1)
+                    If Tok(t, segno) = "=" AndAlso Tok(t, lit).StartsWith("'") Then t(lit) = "IIf(IsNumeric(" & t(lit) & "),CLng(" & t(lit) & ")," & t(lit) & ")"
+                End If
+            Next
+        End Sub
 
         ' (SELECT ...) UNION (SELECT ...): each branch becomes SELECT * FROM (SELECT ...), which
         ' keeps a branch's own ORDER BY or TOP.
