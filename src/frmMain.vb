@@ -295,11 +295,14 @@ Public Class frmMain
 
     End Sub
 
-    ''' <summary>Opens the data explorer owned by this window, closing one already open.</summary>
+    ''' <summary>
+    ''' Opens the data explorer owned by this window on its taxpayer search, closing one already open.
+    ''' </summary>
     Private Function ApriEsploraDati() As frmEsploraGestionaleTarsu
         Dim frm As New frmEsploraGestionaleTarsu
         ChiudiFormFiglio(frm)
         frm.Show(Me)
+        frm.tabcGestionaleTarsu.SelectedTab = frm.tabRicercaIntestatario
         Return frm
     End Function
 

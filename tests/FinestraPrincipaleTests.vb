@@ -36,6 +36,7 @@ Public Class FinestraPrincipaleTests
     <Fact>
     Public Sub ComandoEsploraDatiApreLaRicercaGiaFatta()
         Ambiente.Prepara()
+        Dichiarazioni.DB.ExecQry("INSERT INTO ENT_TARSUAnagraficheContribuenti (CodiceContribuente, CodiceFiscale, Cognome, Nome) VALUES (1, 'RSSMRA80A01H501U', 'ROSSI', 'MARIO')")
         Using frm As New frmMain
             Dim h = frm.Handle
             frm.EvadiComando("EsploraDati_CF", "RSSMRA80A01H501U")
@@ -45,6 +46,8 @@ Public Class FinestraPrincipaleTests
             End While
             Dim esplora = Assert.IsType(Of frmEsploraGestionaleTarsu)(frm.OwnedForms.Single)
             Assert.Equal("RSSMRA80A01H501U", esplora.txtRIFiltroCodFiscale.Text)
+            ' The search ran on the taxpayer tab.
+            Assert.Equal("1 elementi visualizzati", esplora.lblRINumeroRisultati.Text)
             ' An unknown or missing command opens nothing.
             frm.EvadiComando(Nothing, Nothing)
             frm.EvadiComando("ALTRO", "x")
