@@ -40,7 +40,7 @@ Public Class frmLogin
             txtUsername.Text = uname
             txtPassword.Text = pwd
             If comuneUtilizzo IsNot Nothing Then
-                cmbLicenzaComune.SelectedText = comuneUtilizzo
+                cmbLicenzaComune.Text = comuneUtilizzo
             End If
             ' This goes through the same path as a button click, including the button disabling
             ' and the error messages.

@@ -183,7 +183,7 @@ Public Class frmMain
         ' including Esci and the window's close box, ends the application.
         If Disconnetti Then
             RisorseGlobali.frmLogIn.Visible = True
-        Else
+        ElseIf e.CloseReason <> CloseReason.ApplicationExitCall Then
             Application.Exit()
         End If
     End Sub

@@ -57,4 +57,43 @@ Public Class FinestraPrincipaleTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub EsciChiudeLaFinestraELogoutTornaAlLogin()
+        Ambiente.Prepara()
+        Dim login As New frmLogin
+        RisorseGlobali.frmLogIn = login
+        Dim esci As New frmMain
+        ' Load's start-up steps are not under test; showing the window puts it among the open forms.
+        RemoveHandler esci.Load, CType([Delegate].CreateDelegate(GetType(EventHandler), esci, "frmMain_Load"), EventHandler)
+        esci.Show()
+        ' Esci and the close box: Application.Exit closes the window again, which must not call it again.
+        esci.Close()
+        Assert.True(esci.IsDisposed)
+        Dim logout As New frmMain
+        Dim h = logout.Handle
+        login.Visible = False
+        ' What the logout confirmation sets.
+        GetType(frmMain).GetField("Disconnetti", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(logout, True)
+        logout.Close()
+        Assert.True(login.Visible)
+        login.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub AccessoAutomaticoUsaIlComuneDiL()
+        Dim cartella = Ambiente.Prepara("Licenza=Primo|{cartella}/Tares.db" & vbLf & "Licenza=Secondo|{cartella}/Secondo.db")
+        File.Copy(Path.Combine(cartella, "Tares.db"), Path.Combine(cartella, "Secondo.db"))
+        Ambiente.Leggi("Secondo", "UPDATE Utenti SET Password='seconda'")
+        ' Started as a linked product starts it: the login is accepted only on the second municipality's database.
+        Dim info As New Diagnostics.ProcessStartInfo("mono", "Tares.exe /U_admin /P_seconda /L_Secondo") With {.WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory, .UseShellExecute = False}
+        Using programma = Diagnostics.Process.Start(info)
+            Dim fine = Date.Now.AddSeconds(60)
+            While Ambiente.Leggi("Secondo", "SELECT name FROM sqlite_master WHERE name='DatabaseInfo'").Rows.Count = 0 AndAlso Date.Now < fine
+                Threading.Thread.Sleep(500)
+            End While
+            programma.Kill()
+        End Using
+        Assert.Equal(1, Ambiente.Leggi("Secondo", "SELECT * FROM DatabaseInfo").Rows.Count)
+    End Sub
+
 End Class
