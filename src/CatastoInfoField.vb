@@ -266,6 +266,7 @@ Public Class CatastoInfoField
             Case CatastoInfoField.Tipo.NumericoIIIIIIIDDD
                 If RimuoviZeroIniziali = True Then valore = Fn.RimuoviZeroIniziale(valore, -1)
                 ' The last three digits are the decimals: "12345" becomes "12.345".
+                If valore <> "" AndAlso valore.Length < 4 Then valore = valore.PadLeft(4, "0"c)
                 If (valore <> "") Then valore = valore.Substring(0, valore.Length - 3) & "." & valore.Substring(valore.Length - 3, 3)
                 Return Dichiarazioni.DB.fNum(valore)
 
@@ -310,7 +311,7 @@ Public Class CatastoInfoField
                 If confronto Then Return CStr(Dichiarazioni.DB.fDateCmp(valore))
                 Return Dichiarazioni.DB.fDate(valore)
             Case CatastoInfoField.Tipo.DataAAAAMMGG
-                If valore = "000000" Then valore = "" 'Tarsu specifica questo caso
+                If valore = "00000000" Then valore = "" 'Tarsu specifica questo caso
                 If valore <> "" Then
                     giorno = valore.Substring(4, 2)
                     mese = valore.Substring(6, 2)
@@ -351,6 +352,7 @@ Public Class CatastoInfoField
                 Return Dichiarazioni.DB.fNum(valore)
             Case CatastoInfoField.Tipo.NumericoIIIIIIIDD
                 If RimuoviZeroIniziali = True Then valore = Fn.RimuoviZeroIniziale(valore, -1)
+                If valore <> "" AndAlso valore.Length < 3 Then valore = valore.PadLeft(3, "0"c)
                 If (valore <> "") Then valore = valore.Substring(0, valore.Length - 2) & "." & valore.Substring(valore.Length - 2, 2)
                 Return Dichiarazioni.DB.fNum(valore)
 
