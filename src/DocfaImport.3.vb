@@ -442,7 +442,7 @@ Partial Public Class DocfaImport
         Tracciato_DOC_DAT_BeniComuniNonCensibili.Add(New DocfaInfoField("Subalterno6", DocfaInfoField.Tipo.Alfanumerico, 193, 4))
         Tracciato_DOC_DAT_BeniComuniNonCensibili.Add(New DocfaInfoField("PrimoNumeroPiano6", DocfaInfoField.Tipo.Alfanumerico, 197, 4))
         Tracciato_DOC_DAT_BeniComuniNonCensibili.Add(New DocfaInfoField("SecondoNumeroPiano6", DocfaInfoField.Tipo.Alfanumerico, 201, 4))
-        Tracciato_DOC_DAT_BeniComuniNonCensibili.Add(New DocfaInfoField("TerzoNumeroPiano6", DocfaInfoField.Tipo.Numerico, 205, 4))
+        Tracciato_DOC_DAT_BeniComuniNonCensibili.Add(New DocfaInfoField("TerzoNumeroPiano6", DocfaInfoField.Tipo.Alfanumerico, 205, 4))
         Tracciato_DOC_DAT_BeniComuniNonCensibili.Add(New DocfaInfoField("Sezione7", DocfaInfoField.Tipo.Alfanumerico, 209, 3))
         Tracciato_DOC_DAT_BeniComuniNonCensibili.Add(New DocfaInfoField("Foglio7", DocfaInfoField.Tipo.Alfanumerico, 212, 4))
         Tracciato_DOC_DAT_BeniComuniNonCensibili.Add(New DocfaInfoField("Numero7", DocfaInfoField.Tipo.Alfanumerico, 216, 5))
@@ -581,9 +581,9 @@ Partial Public Class DocfaImport
         Tracciato_DOC_DAT_RecordB.Add(New DocfaInfoField("SuperficiePorticato", DocfaInfoField.Tipo.Numerico, 164, 4))
         Tracciato_DOC_DAT_RecordB.Add(New DocfaInfoField("SuperficieLavatoio", DocfaInfoField.Tipo.Numerico, 168, 4))
         Tracciato_DOC_DAT_RecordB.Add(New DocfaInfoField("SuperficiePiscinaCoperta", DocfaInfoField.Tipo.Numerico, 172, 4))
-        ' AltraDestinazioniSpaziCoperti starts at 170 and covers 170-185. That span includes the
-        ' surface fields read at 168-175 just above.
-        Tracciato_DOC_DAT_RecordB.Add(New DocfaInfoField("AltraDestinazioniSpaziCoperti", DocfaInfoField.Tipo.Alfanumerico, 170, 16))
+        ' AltraDestinazioniSpaziCoperti starts at 176 and covers 176-185, just after the surface
+        ' fields read at 168-175 above.
+        Tracciato_DOC_DAT_RecordB.Add(New DocfaInfoField("AltraDestinazioniSpaziCoperti", DocfaInfoField.Tipo.Alfanumerico, 176, 10))
         ' Seven one-character flags for uncovered spaces cover 186-192. The surfaces and counts
         ' that follow are four characters each and start at 193.
         Tracciato_DOC_DAT_RecordB.Add(New DocfaInfoField("FlDestinazioneSpaziCopertiTerrazza", DocfaInfoField.Tipo.Numerico, 186, 1))
@@ -1001,9 +1001,9 @@ Partial Public Class DocfaImport
         Tracciato_DOC_DAT_RecordN.Add(New DocfaInfoField("AccessoCustodito", DocfaInfoField.Tipo.Alfanumerico, 121, 40))
         Tracciato_DOC_DAT_RecordN.Add(New DocfaInfoField("Altro", DocfaInfoField.Tipo.Alfanumerico, 161, 40))
         Tracciato_DOC_DAT_RecordN.Add(New DocfaInfoField("AreaTotaleLorda", DocfaInfoField.Tipo.Numerico, 201, 6))
-        ' AreaCoperta starts at 205 and covers 205-212. That span includes the last two characters
-        ' read by AreaTotaleLorda (201-206).
-        Tracciato_DOC_DAT_RecordN.Add(New DocfaInfoField("AreaCoperta", DocfaInfoField.Tipo.Numerico, 205, 8))
+        ' AreaCoperta starts at 207 and covers 207-212, just after the characters read by
+        ' AreaTotaleLorda (201-206).
+        Tracciato_DOC_DAT_RecordN.Add(New DocfaInfoField("AreaCoperta", DocfaInfoField.Tipo.Numerico, 207, 6))
         Tracciato_DOC_DAT_RecordN.Add(New DocfaInfoField("Tettoie", DocfaInfoField.Tipo.Numerico, 213, 6))
         Tracciato_DOC_DAT_RecordN.Add(New DocfaInfoField("DepositoMateriali", DocfaInfoField.Tipo.Numerico, 219, 6))
         Tracciato_DOC_DAT_RecordN.Add(New DocfaInfoField("PassaggiPiazzaliManovra", DocfaInfoField.Tipo.Numerico, 225, 6))
@@ -1067,7 +1067,7 @@ Partial Public Class DocfaImport
         Tracciato_DOC_DAT_RecordP.Add(New DocfaInfoField("Numero1", DocfaInfoField.Tipo.Alfanumerico, 44, 5))
         Tracciato_DOC_DAT_RecordP.Add(New DocfaInfoField("Denominatore1", DocfaInfoField.Tipo.Numerico, 49, 4))
         Tracciato_DOC_DAT_RecordP.Add(New DocfaInfoField("Subalterno1", DocfaInfoField.Tipo.Alfanumerico, 53, 4))
-        Tracciato_DOC_DAT_RecordP.Add(New DocfaInfoField("Sezione2", DocfaInfoField.Tipo.Numerico, 57, 3))
+        Tracciato_DOC_DAT_RecordP.Add(New DocfaInfoField("Sezione2", DocfaInfoField.Tipo.Alfanumerico, 57, 3))
         Tracciato_DOC_DAT_RecordP.Add(New DocfaInfoField("Foglio2", DocfaInfoField.Tipo.Alfanumerico, 60, 4))
         Tracciato_DOC_DAT_RecordP.Add(New DocfaInfoField("Numero2", DocfaInfoField.Tipo.Alfanumerico, 64, 5))
         Tracciato_DOC_DAT_RecordP.Add(New DocfaInfoField("Denominatore2", DocfaInfoField.Tipo.Numerico, 69, 4))
