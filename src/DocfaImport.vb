@@ -115,6 +115,7 @@ Partial Public Class DocfaImport
                     PlanimetriaTrovato = True
                 End If
             Next
+            zip.Close()
         Next
         If Ris And IdentificativiTrovato And PlanimetriaTrovato Then
             Return True
@@ -125,7 +126,6 @@ Partial Public Class DocfaImport
     Public Function ControllaFileNonImportato(ByVal fileNameParteIniziale As String, ByVal path As String, ByRef IDImport As String) As Boolean
         Dim folderDati As String = LicenseManager.ProductConfiguration.Current.PathFile & "\Controllo"
         Dim Qry As String = "SELECT IDImport FROM ImportDocfa WHERE 1=1 "
-        Dim Sr As StreamReader
         Dim dt As DataTable = Nothing
         If Directory.Exists(folderDati) Then Directory.Delete(folderDati, True)
         Directory.CreateDirectory(folderDati)
@@ -141,7 +141,7 @@ Partial Public Class DocfaImport
         vArrFiles = vFileInfo.GetFiles(fileNameParteIniziale & "*.LIS")
         For Each vFile As System.IO.FileInfo In vArrFiles
             If vFile.Name.Contains("_DOC") Then
-                Sr = New StreamReader(folderDati & "\" & fileNameParteIniziale & "_DOC.LIS")
+                Using Sr As New StreamReader(folderDati & "\" & fileNameParteIniziale & "_DOC.LIS")
                 While Not Sr.EndOfStream
                     Dim stringaTemp As String = Sr.ReadLine
                     For Each field As DocfaInfoField In Tracciato_DOC_LIS
@@ -149,9 +149,9 @@ Partial Public Class DocfaImport
                     Next
                     Exit While
                 End While
-                Sr.Close()
+                End Using
             ElseIf vFile.Name.Contains("_DC") Then
-                Sr = New StreamReader(folderDati & "\" & fileNameParteIniziale & "_DC.LIS")
+                Using Sr As New StreamReader(folderDati & "\" & fileNameParteIniziale & "_DC.LIS")
                 While Not Sr.EndOfStream
                     Dim stringaTemp As String = Sr.ReadLine
                     For Each field As DocfaInfoField In Tracciato_DC_LIS
@@ -159,9 +159,9 @@ Partial Public Class DocfaImport
                     Next
                     Exit While
                 End While
-                Sr.Close()
+                End Using
             ElseIf vFile.Name.Contains("_DM_PL") Then
-                Sr = New StreamReader(folderDati & "\" & fileNameParteIniziale & "_DM_PL.LIS")
+                Using Sr As New StreamReader(folderDati & "\" & fileNameParteIniziale & "_DM_PL.LIS")
                 While Not Sr.EndOfStream
                     Dim stringaTemp As String = Sr.ReadLine
                     For Each field As DocfaInfoField In Tracciato_DM_PL_LIS
@@ -169,7 +169,7 @@ Partial Public Class DocfaImport
                     Next
                     Exit While
                 End While
-                Sr.Close()
+                End Using
             End If
         Next
 
@@ -249,7 +249,7 @@ Partial Public Class DocfaImport
             folderZip = New DirectoryInfo(folderDest)
             vArrFiles = folderZip.GetFiles(nomeFileIniziale & "*.zip")
             For Each vFile As FileInfo In vArrFiles
-                If vFile.Length = 0 Then Exit For
+                If vFile.Length = 0 Then Continue For
                 Dim unzip As New FastZip
                 unzip.ExtractZip(vFile.FullName, folderDest & "\" & NOME_CARTELLA_IMMAGINI_PLANIMETRIE, "")
                 File.Delete(vFile.FullName)
@@ -325,6 +325,7 @@ Partial Public Class DocfaImport
                 Dim Sr As New StreamReader(pathDest)
                 Dim contatore As Integer
                 Dim fields As List(Of DocfaInfoField) = Nothing
+                Try
                 While Not Sr.EndOfStream
                     Dim stringaTemp As String = Sr.ReadLine
                     contatore = stringaTemp.Split(CChar("|")).Length
@@ -341,6 +342,8 @@ Partial Public Class DocfaImport
                             s = "  INSERT INTO ImportCartelleIdentificativi (IDImportCartelleIdentificativi,fIDImport"
                             CmdV = " VALUES (" & DBDocfa.fNum(DBDocfa.ProssimoID("IDImportCartelleIdentificativi", "ImportCartelleIdentificativi", Dbc, Dbt)) & "," & DBDocfa.fNum(lngIDFile)
                             fields = Tracciato_ImportCartelleIdentificativi
+                        Case Else
+                            Continue While
                     End Select
                     For Each field As DocfaInfoField In fields
                         s &= "," & field.Nome
@@ -350,8 +353,9 @@ Partial Public Class DocfaImport
                     DBDocfa.ExecQry(Cmd, Dbc, Dbt)
                 End While
 
-
+                Finally
                 Sr.Close()
+                End Try
             Next
 
             'Referenziazione immagini planimetriche
@@ -366,6 +370,9 @@ Partial Public Class DocfaImport
         Catch ex As Exception
             Dbt.Rollback()
             Throw ex
+        Finally
+            Dbt.Dispose()
+            Dbc.Dispose()
         End Try
     End Sub
 #End Region
