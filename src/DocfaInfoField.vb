@@ -156,8 +156,9 @@ Public Class DocfaInfoField
                     val = Fn.RimuoviZeroIniziale(val, RimuoviZeroLunghezzaMin)
                 End If
                 If Not val = "" Then
-                    ' The last two digits are decimals: "12345" gives "123.45". The value needs at
-                    ' least two characters, or Substring throws.
+                    ' The last two digits are decimals: "12345" gives "123.45". A single digit is
+                    ' padded with a leading zero first, so "5" gives ".05".
+                    val = val.PadLeft(2, "0"c)
                     val = val.Substring(0, val.Length - 2) & "." & val.Substring(val.Length - 2, 2)
                 End If
                 Return Dichiarazioni.DB.fNum(val)
@@ -242,6 +243,7 @@ Public Class DocfaInfoField
                     val = Fn.RimuoviZeroIniziale(val)
                 End If
                 If Not val = "" Then
+                    val = val.PadLeft(2, "0"c)
                     val = val.Substring(0, val.Length - 2) & "." & val.Substring(val.Length - 2, 2)
                 End If
                 Return Dichiarazioni.DB.fNum(val)
