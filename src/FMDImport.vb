@@ -110,7 +110,7 @@ Public Class FMDImport
         ' Every entry of every matching zip is scanned. A zip that cannot be opened throws,
         ' which ControllaFile turns into FileNonImportabile.
         For Each z As System.IO.FileInfo In files 'z: ogni file zip
-            Dim zipFile As ZipFile = New ZipFile(z.FullName)
+            Using zipFile As ZipFile = New ZipFile(z.FullName)
 
             'ogni file in ogni zip
             For Each ze As ZipEntry In zipFile
@@ -128,6 +128,7 @@ Public Class FMDImport
 
 
             Next
+            End Using
 
         Next
 
@@ -180,7 +181,7 @@ Public Class FMDImport
             ' prefix_DOC.LIS; the same applies to _DC.LIS and _DM_PL.LIS below.
             If f.Name.Contains("_DOC") Then
 
-                Dim sr As New System.IO.StreamReader(pathDest & "\" & fileNameParteIniziale & "_DOC.LIS")
+                Using sr As New System.IO.StreamReader(pathDest & "\" & fileNameParteIniziale & "_DOC.LIS")
                 While Not sr.EndOfStream
                     Dim linea As String = sr.ReadLine
                     For Each c As DocfaInfoField In Tracciato_DOC_LIS
@@ -190,12 +191,12 @@ Public Class FMDImport
                     Exit While
 
                 End While
-                sr.Close()
+                End Using
 
             ElseIf f.Name.Contains("_DC") Then
 
                 ' _DC.LIS fields are separated by "|", unlike _DOC.LIS.
-                Dim sr As New System.IO.StreamReader(pathDest & "\" & fileNameParteIniziale & "_DC.LIS")
+                Using sr As New System.IO.StreamReader(pathDest & "\" & fileNameParteIniziale & "_DC.LIS")
                 While Not sr.EndOfStream
                     Dim linea As String = sr.ReadLine
                     For Each c As DocfaInfoField In Tracciato_DC_LIS
@@ -204,11 +205,11 @@ Public Class FMDImport
                     Exit While
 
                 End While
-                sr.Close()
+                End Using
 
             ElseIf f.Name.Contains("_DM_PL") Then
 
-                Dim sr As New System.IO.StreamReader(pathDest & "\" & fileNameParteIniziale & "_DM_PL.LIS")
+                Using sr As New System.IO.StreamReader(pathDest & "\" & fileNameParteIniziale & "_DM_PL.LIS")
                 While Not sr.EndOfStream
                     Dim linea As String = sr.ReadLine
                     For Each c As DocfaInfoField In Tracciato_DM_PL_LIS
@@ -217,7 +218,7 @@ Public Class FMDImport
                     Exit While
 
                 End While
-                sr.Close()
+                End Using
             End If
 
         Next
