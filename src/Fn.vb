@@ -95,7 +95,7 @@ Public Class Fn
 
         ' Reads the date from the database server rather than the local machine. The query is
         ' expected to return exactly one row.
-        Dichiarazioni.DB.ExecQry("SELECT DATE_FORMAT(NOW(),'%d/%m/%Y %h:%i:%s')", tbl, Nothing, Nothing)
+        Dichiarazioni.DB.ExecQry("SELECT DATE_FORMAT(NOW(),'%d/%m/%Y %H:%i:%s')", tbl, Nothing, Nothing)
 
         valore = tbl.Rows(0)(0).ToString
 
@@ -447,7 +447,7 @@ Public Class Fn
         file.WriteLine("padding: 0;")
         file.WriteLine("}")
         file.WriteLine("</style>")
-        file.WriteLine("<meta http-equiv=""Content-Type"" content=""text/html; iso-8859-1"" />")
+        file.WriteLine("<meta http-equiv=""Content-Type"" content=""text/html; charset=iso-8859-1"" />")
         file.WriteLine("<meta http-equiv=""Content-Language"" content=""it"" />")
         file.WriteLine("</head>")
 
