@@ -121,7 +121,7 @@ Public Class InfoField
         ' InizioCampo + Lunghezza exceeds the record length, or while either is still the
         ' constructor default of -1. It is trimmed before the empty-value check, so entries in
         ' VuotoSeValori must be written without padding.
-        Dim res As String = str.Substring(InizioCampo, Lunghezza).Trim
+        Dim res As String = str.Substring(If(IgnoraOffset, InizioCampo, InizioCampo + offset), Lunghezza).Trim
         If VuotoSeValori IsNot Nothing Then
             For Each vL As String In VuotoSeValori
                 If vL = res Then
@@ -220,9 +220,9 @@ Public Class InfoField
             Case Tipo.NumericoIIIIIIIDD
                 If RimuoviZeroIniziali Then res = RimuoviZeroIniziale(res, -1)
                 If res <> "" Then
-                    ' This needs at least 2 characters, and the three-decimal cases below need at
-                    ' least 3. Shorter values throw here, unlike the positional method, which pads
-                    ' first.
+                    ' Short values are padded first, as in the positional method: "5" becomes
+                    ' "005" and then "0.05". The three-decimal cases below pad to four.
+                    If res.Length < 3 Then res = res.PadLeft(3, "0"c)
                     res = res.Substring(0, res.Length - 2) & "." & res.Substring(res.Length - 2, 2)
                 End If
                 Return res
@@ -230,6 +230,7 @@ Public Class InfoField
             Case Tipo.NumericoIIIIIIIDDD
                 If RimuoviZeroIniziali Then res = RimuoviZeroIniziale(res, -1)
                 If res <> "" Then
+                    If res.Length < 4 Then res = res.PadLeft(4, "0"c)
                     res = res.Substring(0, res.Length - 3) & "." & res.Substring(res.Length - 3, 3)
                 End If
                 Return res
@@ -241,6 +242,7 @@ Public Class InfoField
             Case Tipo.NumericoIIIDDD
                 If RimuoviZeroIniziali Then res = RimuoviZeroIniziale(res, -1)
                 If res <> "" Then
+                    If res.Length < 4 Then res = res.PadLeft(4, "0"c)
                     res = res.Substring(0, res.Length - 3) & "." & res.Substring(res.Length - 3, 3)
                 End If
                 Return res
@@ -249,10 +251,10 @@ Public Class InfoField
                     res = ""
                 End If
                 If res <> "" Then
+                    Dim gg As String = res.Substring(0, 2)
                     Dim mm As String = res.Substring(2, 2)
-                    Dim gg As String = res.Substring(4, 2)
-                    Dim aa As String = "20" & res.Substring(0, 2)
-                    res = aa & "/" & mm & "/" & gg
+                    Dim aa As String = "20" & res.Substring(4, 2)
+                    res = gg & "/" & mm & "/" & aa
 
                 End If
                 Return res
@@ -266,7 +268,7 @@ Public Class InfoField
     ''' helpers instead of being returned as text.
     ''' </summary>
     Function OttieniValoreDB(ByVal str As String, Optional ByVal confronto As Boolean = False, Optional ByVal offset As Integer = 0) As String
-        Dim res As String = str.Substring(InizioCampo, Lunghezza).Trim
+        Dim res As String = str.Substring(If(IgnoraOffset, InizioCampo, InizioCampo + offset), Lunghezza).Trim
         If VuotoSeValori IsNot Nothing Then
             For Each vL As String In VuotoSeValori
                 If vL = res Then
@@ -379,10 +381,10 @@ Public Class InfoField
                     res = ""
                 End If
                 If res <> "" Then
+                    Dim gg As String = res.Substring(0, 2)
                     Dim mm As String = res.Substring(2, 2)
-                    Dim gg As String = res.Substring(4, 2)
-                    Dim aa As String = "20" & res.Substring(0, 2)
-                    res = aa & "/" & mm & "/" & gg
+                    Dim aa As String = "20" & res.Substring(4, 2)
+                    res = gg & "/" & mm & "/" & aa
 
                 End If
                 If confronto Then Return CStr(DB.fDateCmp(res)) Else : Return DB.fDate(res)
@@ -578,7 +580,7 @@ Public Class InfoField
                 End If
                 If confronto Then Return CStr(DB.fDateCmp(res)) Else : Return DB.fDate(res)
             Case Tipo.DataAAAAMMGG
-                If res = "000000" Then
+                If res = "000000" Or res = "00000000" Then
                     res = ""
                 End If
 
