@@ -493,7 +493,7 @@ Public Class Locazioni
 
 
         TBAttiLocazioneDati = "locazioniattimanualidati"
-        TBAttiLocazioneNegozi = "locazionicontrattitelematicinegozi"
+        TBAttiLocazioneNegozi = "locazioniattimanualinegozi"
         TBImport = "locazioniimport"
 
         Dim sql As String
