@@ -41,8 +41,8 @@ Partial Public Class ReportBonificaBancaDatiDenunceTarsu
         Dim tblDatiEredi As DataTable
         Dim tblDevoluzioni As DataTable
 
-        ' Stays "0" for the whole method. It is written under the header column "Catasto SISTER
-        ' Num.Imm".
+        ' Starts at "0" and then holds the number of SISTER units found. It is written under the
+        ' header column "Catasto SISTER Num.Imm".
         Dim datiProvenienza As String = "0"
 
         Dim IndiceContitolare As Integer
@@ -91,6 +91,9 @@ Partial Public Class ReportBonificaBancaDatiDenunceTarsu
         ' A Nothing or empty result gives "N" in the Catasto SISTER column and skips the CATIMM
         ' and CATS blocks.
         tblImmobili = Elaborazione2OttieniImmobiliCatastoSISTER(fIDCatastoSister, "", "", "", "", False, cfpiva)
+        If Not (tblImmobili Is Nothing) Then
+            datiProvenienza = tblImmobili.Rows.Count.ToString
+        End If
 
         ' Only the first owner row feeds the summary line. With no owners, the tax-code and VAT
         ' fields are written empty, not omitted, so the column count does not change.

@@ -213,7 +213,7 @@ INSERT INTO locazioniattimanualisoggetti (fIDImport, fIDDati, TipoSoggetto, Prog
         Assert.Equal(2, Righe(rep2, "D", "DMIMM").Count)
         ' No metric data: inheritance, leases and the units they lead to.
         Dim rep3 = rep("3_IncrocioCodFiscaleNessunaCorrispondenza")
-        Assert.Equal({"S", """0""", "S", "S"}, Righe(rep3, "D", "DTIMMSOG").Single().Skip(15).Take(4).ToArray())
+        Assert.Equal({"S", """1""", "S", "S"}, Righe(rep3, "D", "DTIMMSOG").Single().Skip(15).Take(4).ToArray())
         Assert.Single(Righe(rep3, "D", "SUCCDEF"))
         Assert.Single(Righe(rep3, "D", "LOCTSOGG").Where(Function(c) c(6) = """GLLPLA85E45F205V"""))
         Assert.Equal({"""4""", """40"""}, Righe(rep3, "D", "DMIMM").Single().Skip(5).Take(2).ToArray())
