@@ -72,9 +72,11 @@ Partial Public Class ReportBonificaBancaDatiDenunceTarsu
         ' The query runs only for a non-blank id that parses as a Long.
         If idstrada.Trim <> "" AndAlso IsLong(idstrada) Then
             DBTarsu.ExecQry(Stringa_Sql, TDBIndirizzo)
-            codstradinterno = TDBIndirizzo.Rows.Item(0)("CodStradaEnte").ToString.Trim.ToUpper
-            toponim = TDBIndirizzo.Rows.Item(0)("Specifica").ToString.Trim.ToUpper
-            denomi = TDBIndirizzo.Rows.Item(0)("Denominazione").ToString.Trim.ToUpper
+            If TDBIndirizzo IsNot Nothing AndAlso TDBIndirizzo.Rows.Count > 0 Then
+                codstradinterno = TDBIndirizzo.Rows.Item(0)("CodStradaEnte").ToString.Trim.ToUpper
+                toponim = TDBIndirizzo.Rows.Item(0)("Specifica").ToString.Trim.ToUpper
+                denomi = TDBIndirizzo.Rows.Item(0)("Denominazione").ToString.Trim.ToUpper
+            End If
         End If
 
     End Sub
