@@ -211,13 +211,22 @@ Partial Public Class ReportBonificaBancaDatiDenunceTarsu
     ' extension such as ".csv". For example, "out.csv" becomes "out_E2_Rep1_...csv". A path
     ' shorter than four characters throws here, before any report is opened. Existing report files
     ' are overwritten.
-    Dim repStream1 As New StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E2_Rep1_IncrocioCodFiscaleUnaCorrispondenzaDatiMetrici"), False, System.Text.Encoding.Default)
-    Dim repStream2 As New StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E2_Rep2_IncrocioCodFiscalePiuCorrispondenzaDatiMetrici"), False, System.Text.Encoding.Default)
-    Dim repStream3 As New StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E2_Rep3_IncrocioCodFiscaleNessunaCorrispondenzaDatiMetrici"), False, System.Text.Encoding.Default)
+    Dim repStream1 As StreamWriter = Nothing
+    Dim repStream2 As StreamWriter = Nothing
+    Dim repStream3 As StreamWriter = Nothing
+    Dim streamerror As StreamWriter = Nothing
+    Try
+      repStream1 = New StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E2_Rep1_IncrocioCodFiscaleUnaCorrispondenzaDatiMetrici"), False, System.Text.Encoding.Default)
+      repStream2 = New StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E2_Rep2_IncrocioCodFiscalePiuCorrispondenzaDatiMetrici"), False, System.Text.Encoding.Default)
+      repStream3 = New StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E2_Rep3_IncrocioCodFiscaleNessunaCorrispondenzaDatiMetrici"), False, System.Text.Encoding.Default)
 
-    ' The log name is relative, so it lands in the current working directory. Each run replaces
-    ' it.
-    Dim streamerror As New StreamWriter("report15Err.log")
+      ' The log name is relative, so it lands in the current working directory. Each run replaces
+      ' it.
+      streamerror = New StreamWriter("report15Err.log")
+    Catch
+      Elaborazione2ChiudiStream(repStream1, repStream2, repStream3, streamerror)
+      Throw
+    End Try
 
     Dim lstCodiceFiscale As List(Of String)
 
@@ -233,13 +242,21 @@ Partial Public Class ReportBonificaBancaDatiDenunceTarsu
 
     'Fase preparazione dati
 
-    tblDenunceTarsu = Elaborazione2OttieniSoggettiAnalizzareDenunceTarsu(filtroSoloAttive, filtroCategoria, escludiIdentificativiSoloFoglioNumero)
+    Try
+      tblDenunceTarsu = Elaborazione2OttieniSoggettiAnalizzareDenunceTarsu(filtroSoloAttive, filtroCategoria, escludiIdentificativiSoloFoglioNumero)
+    Catch
+      Elaborazione2ChiudiStream(repStream1, repStream2, repStream3, streamerror)
+      Throw
+    End Try
 
     'Fase esecuzione
     mElaborazione2Annullata = False
 
     Elaborazione2ProgressoCorrente = 0
     Elaborazione2NumeroErrori = 0
+    Elaborazione2NumeroVerificheReport1 = 0
+    Elaborazione2NumeroVerificheReport2 = 0
+    Elaborazione2NumeroVerificheReport3 = 0
 
     Elaborazione2NumeroRecordElaborare = tblDenunceTarsu.Rows.Count
 
@@ -328,6 +345,12 @@ Partial Public Class ReportBonificaBancaDatiDenunceTarsu
     repStream2.Close()
     repStream3.Close()
 
+  End Sub
+
+  Private Sub Elaborazione2ChiudiStream(ByVal ParamArray writers() As StreamWriter)
+    For Each w As StreamWriter In writers
+      If w IsNot Nothing Then w.Close()
+    Next
   End Sub
 
   Public Function Elaborazione2SuccessioniLocazioniOttieniImmobiliDatiMetriciTarsu(ByVal tblSuccessioni As DataTable, ByVal tblLocazioni As DataTable)
