@@ -181,18 +181,21 @@ Partial Public Class ReportBonificaBancaDatiDenunceTarsu
         Dim lstCFPIVAVerificare As New List(Of String)
 
         'apro un file di output e li scarico i dettagli
-        Dim fOutput1 As New IO.StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E1_Rep1_DatiMetriciSup0"), False, System.Text.Encoding.Default)
+        Dim fOutput1 As IO.StreamWriter = Nothing, fOutput2 As IO.StreamWriter = Nothing, fOutput3 As IO.StreamWriter = Nothing
+        Dim fOutput4 As IO.StreamWriter = Nothing, fOutput5 As IO.StreamWriter = Nothing, fError As IO.StreamWriter = Nothing
+        Try
+        fOutput1 = New IO.StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E1_Rep1_DatiMetriciSup0"), False, System.Text.Encoding.Default)
         ' Each report file name, this one and the one above, is built by inserting a suffix before
         ' the last four characters. This assumes a four-character extension, so "out.txt" becomes
         ' "out_E1_Rep2_DenunceSupDatiMetrici.txt". A name shorter than four characters makes
         ' Insert throw. Existing files are overwritten.
-        Dim fOutput2 As New IO.StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E1_Rep2_DenunceSupDatiMetrici"), False, System.Text.Encoding.Default)
-        Dim fOutput3 As New IO.StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E1_Rep3_DenunceInfDatiMetrici"), False, System.Text.Encoding.Default)
-        Dim fOutput4 As New IO.StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E1_Rep4_DenunceUgualeDatiMetrici"), False, System.Text.Encoding.Default)
-        Dim fOutput5 As New IO.StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E1_Rep5_NonTrovatoDatiMetrici"), False, System.Text.Encoding.Default)
+        fOutput2 = New IO.StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E1_Rep2_DenunceSupDatiMetrici"), False, System.Text.Encoding.Default)
+        fOutput3 = New IO.StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E1_Rep3_DenunceInfDatiMetrici"), False, System.Text.Encoding.Default)
+        fOutput4 = New IO.StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E1_Rep4_DenunceUgualeDatiMetrici"), False, System.Text.Encoding.Default)
+        fOutput5 = New IO.StreamWriter(fileOutput.Insert(fileOutput.Length - 4, "_E1_Rep5_NonTrovatoDatiMetrici"), False, System.Text.Encoding.Default)
         ' The error log is opened relative to the current working directory and overwritten on
         ' every run.
-        Dim fError As New IO.StreamWriter("report15Err.log")
+        fError = New IO.StreamWriter("report15Err.log")
 
         ' The connection must be set before the identifiers query below.
         ConnessionUtilizzare = Dichiarazioni.DB.OttieniConnesione
@@ -201,10 +204,13 @@ Partial Public Class ReportBonificaBancaDatiDenunceTarsu
 
         'prima di tutto azzero i contatori
         mElaborazione1Annullata = False
-        ' Only the run-level counters are reset. The five per-report counters are not, so they
-        ' keep adding up across runs on the same instance.
         Elaborazione1ProgressoCorrente = 0
         Elaborazione1NumeroErrori = 0
+        Elaborazione1NumeroVerificheReport1 = 0
+        Elaborazione1NumeroVerificheReport2 = 0
+        Elaborazione1NumeroVerificheReport3 = 0
+        Elaborazione1NumeroVerificheReport4 = 0
+        Elaborazione1NumeroVerificheReport5 = 0
         'stimo il numero degli elementi da elaborare
         Elaborazione1NumeroRecordElaborare = tblIdentificativiImmobiliAnalizzare.Rows.Count
 
@@ -377,12 +383,14 @@ Partial Public Class ReportBonificaBancaDatiDenunceTarsu
             End Try
         Next
 
-        fError.Close()
-        fOutput1.Close()
-        fOutput2.Close()
-        fOutput3.Close()
-        fOutput4.Close()
-        fOutput5.Close()
+        Finally
+            If fError IsNot Nothing Then fError.Close()
+            If fOutput1 IsNot Nothing Then fOutput1.Close()
+            If fOutput2 IsNot Nothing Then fOutput2.Close()
+            If fOutput3 IsNot Nothing Then fOutput3.Close()
+            If fOutput4 IsNot Nothing Then fOutput4.Close()
+            If fOutput5 IsNot Nothing Then fOutput5.Close()
+        End Try
 
     End Sub
 
