@@ -132,7 +132,13 @@ Public Class TARSUGestionale
 
         Dim dbTarsu As Data.Common.DbConnection = Dichiarazioni.DB.OttieniConnesione
         ' Opening the StreamWriter on a path creates the log file, or overwrites an existing one.
-        Dim lw As System.IO.StreamWriter = New System.IO.StreamWriter(fileLog)
+        Dim lw As System.IO.StreamWriter = Nothing
+        Try
+            lw = New System.IO.StreamWriter(fileLog)
+        Catch
+            dbTarsu.Close()
+            Throw
+        End Try
         Try
             'Importo il file denunce
             Call ImportaTracciato(pathTabDenunce, Tracciato_TARSU_DENUNCE, Tracciato_TARSU_DENUNCE_NOME_TABELLA, dbTarsu, lw)
