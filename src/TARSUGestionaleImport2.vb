@@ -372,6 +372,9 @@ Public Class TARSUGestionaleImport2
 
         Catch ex As Exception
             Throw ex
+        Finally
+            sw.Close()
+            wb.close()
         End Try
     End Sub
 

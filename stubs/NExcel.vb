@@ -70,6 +70,11 @@ Namespace NExcel
             End Using
             Return wb
         End Function
+
+        ''' <summary>Releases the sheets read; the file itself is already closed after reading.</summary>
+        Public Sub close()
+            Sheets.Clear()
+        End Sub
     End Class
 
 End Namespace
