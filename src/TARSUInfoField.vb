@@ -142,9 +142,10 @@ Public Class TARSUInfoField
   ''' </summary>
   Public Function OttieniValoreDB(str As String, Optional confronto As Boolean = False, Optional offset As Integer = 0) As String
 
-    ' InizioCampo is zero-based here, and the line must hold at least InizioCampo + Lunghezza
-    ' characters or Substring throws. The constructor's -1 defaults always throw on this path.
-    Dim res As String = str.Substring(InizioCampo, Lunghezza).Trim()
+    ' InizioCampo (moved by offset unless IgnoraOffset is set) is zero-based here, and the line must
+    ' hold at least that start + Lunghezza characters or Substring throws. The constructor's -1
+    ' defaults always throw on this path.
+    Dim res As String = str.Substring(If(Me.IgnoraOffset, InizioCampo, InizioCampo + offset), Lunghezza).Trim()
 
     If (Me.VuotoSeValori IsNot Nothing) Then
       ' Blanking compares the trimmed field for an exact match before any type handling, so a
@@ -255,6 +256,7 @@ Public Class TARSUInfoField
         If (Me.RimuoviZeroIniziali) Then res = Fn.RimuoviZeroIniziale(res, -1)
         If (res <> "") Then
           ' The last two digits become the decimals: "12345" gives "123.45".
+          If (res.Length < 3) Then res = res.PadLeft(3, "0"c)
           res = res.Substring(0, res.Length - 2) & "." & res.Substring(res.Length - 2, 2)
         End If
         Return DB.fNum(res)
@@ -262,6 +264,7 @@ Public Class TARSUInfoField
       Case Tipo.NumericoIIIIIIIDDD
         If (Me.RimuoviZeroIniziali) Then res = Fn.RimuoviZeroIniziale(res, -1)
         If (res <> "") Then
+          If (res.Length < 4) Then res = res.PadLeft(4, "0"c)
           res = res.Substring(0, res.Length - 3) & "." & res.Substring(res.Length - 3, 3)
         End If
         Return DB.fNum(res)
@@ -484,7 +487,7 @@ Public Class TARSUInfoField
         End If
 
       Case Tipo.DataAAAAMMGG
-        If valore = "000000" Then valore = ""
+        If valore = "00000000" Then valore = ""
 
         If (valore <> "") Then
 
@@ -558,6 +561,7 @@ Public Class TARSUInfoField
       Case Tipo.NumericoIIIIIIIDD
         If (Me.RimuoviZeroIniziali) Then valore = Fn.RimuoviZeroIniziale(valore, -1)
         If (valore <> "") Then
+          If (valore.Length < 3) Then valore = valore.PadLeft(3, "0"c)
           valore = valore.Substring(0, valore.Length - 2) & "." & valore.Substring(valore.Length - 2, 2)
         End If
         Return DB.fNum(valore)
