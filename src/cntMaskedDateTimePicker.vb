@@ -41,6 +41,7 @@ Public Class cntMaskedDateTimePicker
     Protected Overrides Sub OnGotFocus(ByVal e As System.EventArgs)
 
         ' Focus always goes to the typed field, not the picker.
+        MyBase.OnGotFocus(e)
         Me.MaskedTextBox1.Focus()
 
     End Sub
