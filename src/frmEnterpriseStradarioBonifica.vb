@@ -71,6 +71,7 @@ Public Class frmEnterpriseStradarioBonifica
         ' shown.
         myEx.DatiExport = grdDatiMetriciStradario
         myEx.ShowDialog()
+        myEx.Dispose()
 
     End Sub
 
@@ -123,6 +124,7 @@ Public Class frmEnterpriseStradarioBonifica
             .CodStrada = grdDatiMetriciStradario.SelectedRows(0).Cells("CodStradaEnte").Value.ToString()
             .ShowDialog()
         End With
+        myStrDatiMetrici.Dispose()
 
     End Sub
 
@@ -141,6 +143,7 @@ Public Class frmEnterpriseStradarioBonifica
             .Denominazione = grdDatiMetriciStradario.SelectedRows(0).Cells("Denominazione").Value.ToString()
             .ShowDialog()
         End With
+        myStrDatiMetrici.Dispose()
     End Sub
 
     Private Sub btnDatiMetriciEliminaSomiglianze_Click(sender As Object, e As System.EventArgs) Handles btnDatiMetriciEliminaSomiglianze.Click
