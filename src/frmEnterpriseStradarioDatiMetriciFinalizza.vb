@@ -7,6 +7,7 @@ Public Class frmEnterpriseStradarioDatiMetriciFinalizza
             Exit Sub
         End If
 
+        btnDatiMetriciAvviaFinalizzazione.Enabled = False
         bckDatiMetriciFinalizzaStradario.RunWorkerAsync()
 
     End Sub
@@ -30,6 +31,10 @@ Public Class frmEnterpriseStradarioDatiMetriciFinalizza
     End Sub
 
     Private Sub bckDatiMetriciFinalizzaStradario_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bckDatiMetriciFinalizzaStradario.RunWorkerCompleted
+        btnDatiMetriciAvviaFinalizzazione.Enabled = True
+        If e.Error IsNot Nothing Then
+            MessageBox.Show(e.Error.Message, "Errore", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End If
 
     End Sub
 End Class
