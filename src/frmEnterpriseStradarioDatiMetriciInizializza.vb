@@ -66,6 +66,9 @@ Public Class frmEnterpriseStradarioDatiMetriciInizializza
         'Riabilito i gruppi
         gbxAvviaCreazioneStradario.Enabled = True
         gbxAssociazioneIdentificativi.Enabled = True
+        If e.Error IsNot Nothing Then
+            MessageBox.Show("Errore durante l'esecuzione: " & e.Error.Message, "Errore", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End If
     End Sub
 
     Private Sub btnDatiMetriciStradarioAssociaIdentificativi_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDatiMetriciStradarioAssociaIdentificativi.Click
