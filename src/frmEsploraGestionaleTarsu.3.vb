@@ -88,7 +88,7 @@ Partial Public Class frmEsploraGestionaleTarsu
                     ' The holder's own value is sent, not the Docfa cell, so the linked product
                     ' receives a single code even when the cell holds more than one.
                     CF = grdRIIntestatari.SelectedRows.Item(0).Cells("CodiceFiscale").Value.ToString
-                ElseIf grdRIDocfa.SelectedRows.Item(0).Cells("CF").Value.ToString.ToUpper.Contains(grdRIIntestatari.SelectedRows.Item(0).Cells("PartitaIVA").Value.ToString.ToUpper) Then
+                ElseIf grdRIIntestatari.SelectedRows.Item(0).Cells("PartitaIVA").Value.ToString <> "" AndAlso grdRIDocfa.SelectedRows.Item(0).Cells("CF").Value.ToString.ToUpper.Contains(grdRIIntestatari.SelectedRows.Item(0).Cells("PartitaIVA").Value.ToString.ToUpper) Then
                     CF = grdRIIntestatari.SelectedRows.Item(0).Cells("PartitaIVA").Value.ToString
                 Else
                     ' If neither the tax code nor the VAT number is found in the Docfa cell, the
