@@ -219,6 +219,8 @@ Public Class frmImportDocfa
                 ' text.
                 If linea.IDImport = "" Then
                     AggiornaImportato(linea.Path, linea.NomeFile, -1, "Import in corso...")
+                    RemoveHandler myDocfaImport.MessaggioImport, AddressOf Import_MessaggioImport
+                    RemoveHandler myFMDImport.MessaggioImport, AddressOf Import_MessaggioImport
                     AddHandler myDocfaImport.MessaggioImport, AddressOf Import_MessaggioImport
                     AddHandler myFMDImport.MessaggioImport, AddressOf Import_MessaggioImport
                     If linea.Tipo = DocfaImport.TipoImport.Cartella Or linea.Tipo = DocfaImport.TipoImport.File Then
