@@ -155,6 +155,9 @@ Public Class frmImportGestionaleTarsu
     Private Sub bckImport_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bckImport.RunWorkerCompleted
         Me.btnAnnullaImport.Visible = False
         Me.btnAvviaImport.Visible = True
+        btnSfogliaTARSUContribuenti.Enabled = True
+        btnSfogliaTARSUDenunce.Enabled = True
+        btnSfogliaTARSUOggetti.Enabled = True
         ' Whatever the outcome, the bar is left full at the end.
         pbarImport.Maximum = 1
         pbarImport.Value = 1
