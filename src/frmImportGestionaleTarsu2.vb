@@ -103,6 +103,8 @@ Public Class frmImportGestionaleTarsu2
 
             Dim InfFlussi As New List(Of InformazioniFlusso)
             For Each lvItem As ListViewItem In lstFileImport.Items
+                ' Rows for files that cannot be imported have only three columns and are left out.
+                If lvItem.SubItems.Count < 4 Then Continue For
                 Dim Inf As New InformazioniFlusso
 
                 Inf.Path = lvItem.SubItems(1).Text & "\" & lvItem.SubItems(0).Text
@@ -183,6 +185,7 @@ Public Class frmImportGestionaleTarsu2
                 End If
 
                 AggiornaImportato(inf.Path, -1, "")
+                RemoveHandler impFlus.MessaggioImport, AddressOf Import_MessaggioImport
                 AddHandler impFlus.MessaggioImport, AddressOf Import_MessaggioImport
 
                 ' The extension test ignores case and surrounding spaces.
