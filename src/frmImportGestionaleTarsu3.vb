@@ -221,6 +221,7 @@ Public Class frmImportGestionaleTarsu3
                 ' orange status.
                 If inf.IDImport <> "" Then Continue For
                 AggiornaImportato(inf.Path, -1, "")
+                RemoveHandler impFlus.MessaggioImport, AddressOf Import_MessaggioImport
                 AddHandler impFlus.MessaggioImport, AddressOf Import_MessaggioImport
                 impFlus.EseguiImport(inf.Path)
                 AggiornaImportato(inf.Path, 0, "")
