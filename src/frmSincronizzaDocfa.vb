@@ -480,7 +480,7 @@ Public Class frmSincronizzaDocfa
         s = " UPDATE FMDImmobili SET IncrociaDocfa=NULL"
         DBDocfa.ExecQry(s, cn)
 
-        s = " UPDATE FMDImmobili SET IncrociaDocfa=NULL"
+        s = " UPDATE FMDImmobili SET BeneNonCensibile=NULL"
         DBDocfa.ExecQry(s, cn)
         ' INNER JOIN: FMD records whose fIDImport has no ImportDocfa row are not processed at all.
         s = "  SELECT FMDImmobili.*,ImportDocfa.PeriodoRiferimento "
@@ -520,8 +520,8 @@ Public Class frmSincronizzaDocfa
             'BENI COMUNI NON CENSIBILI FMD
             s = "  SELECT * FROM BeniComuniNonCensibili "
             ' The FMD record's F coordinates are compared with each of the six
-            ' Sezione/Foglio/Numero/Subalterno slots. BeneNonCensibile is only ever set to 'S'
-            ' here and is not reset at the start, so a value written by an earlier run stays.
+            ' Sezione/Foglio/Numero/Subalterno slots. BeneNonCensibile is cleared at the start
+            ' and set to 'S' here only when a match exists.
             s += " WHERE  (      Sezione1=" & DBDocfa.fStr(dt.Rows(i).Item("FSez").ToString)
             s += "  AND Foglio1=" & DBDocfa.fStr(dt.Rows(i).Item("FFoglio").ToString)
             s += "            AND Numero1=" & DBDocfa.fStr(dt.Rows(i).Item("FPart").ToString)
