@@ -108,6 +108,8 @@ Public Class CatastoDocfaTests
         Assert.Equal(3, Conta("Docfa", "UnitaImmobiliari"))
         Assert.Equal(542.28, CDbl(Valore("Docfa", "SELECT RenditaCatastale FROM UnitaImmobiliari WHERE Subalterno='1'")))
         Assert.Equal(2, Conta("Docfa", "RecordH"))
+        ' The other covered spaces are read after the pool surface, not over the surfaces.
+        Assert.Equal("12|CANTINA", Valore("Docfa", "SELECT SuperficieLavatoio || '|' || AltraDestinazioniSpaziCoperti FROM RecordB"))
         ' Decimal values with a comma reach the tables (rendita, consistenza, polygon surfaces).
         Assert.Equal(542.28, CDbl(Valore("Docfa", "SELECT RenditaEuro FROM DatiCensuari WHERE IdentificativoImmobile='1001'")))
         Assert.Equal(5.5, CDbl(Valore("Docfa", "SELECT Consistenza FROM DatiCensuari WHERE IdentificativoImmobile='1001'")))

@@ -89,6 +89,14 @@ Public Class ImportGestionaleTests
         Assert.Equal("GAMMA SRL|01234567890|01234567890|1272", Valore("Tares", "SELECT RagioneSociale || '|' || CodiceFiscale || '|' || PartitaIVA || '|' || ComuneIstat FROM ENT_TARSUAnagraficheContribuenti WHERE CodiceContribuente=2"))
         Assert.Equal("2024|1|85.0|VIA ROMA|12|345|2", Valore("Tares", "SELECT d.AnnoDenuncia || '|' || d.CodiceContribuenteTARSU || '|' || d.SuperficieDichiarata || '|' || o.DescrizioneVia || '|' || o.FoglioCatastale || '|' || o.NumeroMappaleCatastale || '|' || o.SubalternoCatastale FROM ENT_TARSUDenunce d INNER JOIN ENT_TARSUOggetti o ON d.CodiceOggetto=o.CodiceOggetto WHERE d.NumeroDenuncia=1"))
         Assert.Equal("2", Valore("Tares", "SELECT CodiceContribuenteTARSU FROM ENT_TARSUDenunce WHERE NumeroDenuncia=3"))
+
+        ' A tax of five cents keeps one digit once the zeros go, and the file still goes in.
+        Dim centesimi = Path.Combine(Ambiente.Cartella, "centesimi.txt")
+        Dim righe = File.ReadAllLines(Path.Combine(Dati, "l290.txt"))
+        righe(3) = righe(3).Substring(0, 45) & "0000000000005" & righe(3).Substring(58)
+        File.WriteAllLines(centesimi, righe)
+        imp.EseguiImport(centesimi)
+        Assert.Equal("2/3/3", Conteggi())
     End Sub
 
     <Fact>

@@ -189,6 +189,10 @@ INSERT INTO locazioniattimanualisoggetti (fIDImport, fIDDati, TipoSoggetto, Prog
         Assert.Equal("""55""", Righe(rep5, "D", "LOCM").Single()(6))
         Assert.Equal({"""4""", """40"""}, Righe(rep5, "D", "DMIMM").Single().Skip(5).Take(2).ToArray())
         Assert.Equal("""50""", Righe(rep5, "D", "CATS").Single()(9))
+
+        ' A second run on the same instance numbers its checks from the start again.
+        elab.Elaborazione1Avvia("", "", "", True, "", "2", 0, True, False, "0", file)
+        Assert.Equal(r2(0), Righe(rep("Rep2_DenunceSupDatiMetrici"), "D", "DTIMMSOG").Single()(0))
     End Sub
 
     <Fact>
@@ -217,6 +221,10 @@ INSERT INTO locazioniattimanualisoggetti (fIDImport, fIDDati, TipoSoggetto, Prog
         Assert.Single(Righe(rep3, "D", "SUCCDEF"))
         Assert.Single(Righe(rep3, "D", "LOCTSOGG").Where(Function(c) c(6) = """GLLPLA85E45F205V"""))
         Assert.Equal({"""4""", """40"""}, Righe(rep3, "D", "DMIMM").Single().Skip(5).Take(2).ToArray())
+
+        ' A second run on the same instance numbers its checks from the start again.
+        elab.Elaborazione2Avvia(False, "", "2", 0, True, False, file)
+        Assert.Equal(r2(0), Righe(rep2, "D", "DTIMMSOG").Single()(0))
     End Sub
 
     <Fact>
