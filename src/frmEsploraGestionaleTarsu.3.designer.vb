@@ -1,4 +1,0 @@
-Partial Class frmEsploraGestionaleTarsu
-    Inherits TaresForm
-
-End Class
