@@ -1,5 +1,5 @@
 -- Gallarex database (Dichiarazioni.DBGallarex, product Gallarex).
--- Inheritances (successioni*) and leases (locazioni*) with their lookups and comuni, as the reports read them (issue 8).
+-- Inheritances (successioni*) and leases (locazioni*) with their lookups and comuni, as the reports read them.
 CREATE TABLE comuni (codice_catastale VARCHAR(4) PRIMARY KEY, comune VARCHAR(100), provincia VARCHAR(2));
 
 CREATE TABLE successionidefunti (IDDefunto INTEGER PRIMARY KEY, Anno VARCHAR(4), Ufficio VARCHAR(10), Volume VARCHAR(10), Numero VARCHAR(10), Sottonumero VARCHAR(10), DataApertura DATE, TipoDichiarazione INTEGER, CFDefunto VARCHAR(16), CognomeDefunto VARCHAR(100), NomeDefunto VARCHAR(100), SessoDefunto VARCHAR(1), LuogoNascitaDefunto VARCHAR(100), ProvinciaNascitaDefunto VARCHAR(2), DataNascitaDefunto DATE, IndirizzoResidenzaDefunto VARCHAR(255), CittaResidenzaDefunto VARCHAR(100), ProvinciaResidenzaDefunto VARCHAR(2), Comune VARCHAR(4));
