@@ -454,12 +454,12 @@ Partial Public Class ReportBonificaBancaDatiDenunceTarsu
             Case 1
                 If tblImmDM.Rows(0)("fIDStrada").ToString().Trim <> "" Then
                     Dim codice_stradario As String = ""
-                    Dim surrDenomUff As String = ""
-                    Dim surrTipo As String = ""
+                    Dim toponimo As String = ""
+                    Dim denominazione As String = ""
                     ' Fills codice_stradario from the survey street id. The TARSU code is trimmed
                     ' and uppercased before comparing, while codice_stradario is compared as
                     ' returned.
-                    Call StradarioDatiMetriciOttieniInformazioni(tblImmDM.Rows(0)("fIDStrada").ToString().Trim, codice_stradario, surrDenomUff, surrTipo)
+                    Call StradarioDatiMetriciOttieniInformazioni(tblImmDM.Rows(0)("fIDStrada").ToString().Trim, codice_stradario, toponimo, denominazione)
                     If includiConfrontoCivico = False Then
                         If tblImmDT.Rows(0)("CodiceStradario").ToString().Trim.ToUpper <> codice_stradario Then
                             strDifferenzaIndirizzo = "S"
