@@ -224,7 +224,7 @@ Partial Public Class ReportBonificaBancaDatiDenunceTarsu
       ' it.
       streamerror = New StreamWriter("report15Err.log")
     Catch
-      Elaborazione2ChiudiStream(repStream1, repStream2, repStream3, streamerror)
+      ChiudiStream(repStream1, repStream2, repStream3, streamerror)
       Throw
     End Try
 
@@ -245,7 +245,7 @@ Partial Public Class ReportBonificaBancaDatiDenunceTarsu
     Try
       tblDenunceTarsu = Elaborazione2OttieniSoggettiAnalizzareDenunceTarsu(filtroSoloAttive, filtroCategoria, escludiIdentificativiSoloFoglioNumero)
     Catch
-      Elaborazione2ChiudiStream(repStream1, repStream2, repStream3, streamerror)
+      ChiudiStream(repStream1, repStream2, repStream3, streamerror)
       Throw
     End Try
 
@@ -347,7 +347,7 @@ Partial Public Class ReportBonificaBancaDatiDenunceTarsu
 
   End Sub
 
-  Private Sub Elaborazione2ChiudiStream(ByVal ParamArray writers() As StreamWriter)
+  Private Sub ChiudiStream(ByVal ParamArray writers() As StreamWriter)
     For Each w As StreamWriter In writers
       If w IsNot Nothing Then w.Close()
     Next

@@ -384,12 +384,7 @@ Partial Public Class ReportBonificaBancaDatiDenunceTarsu
         Next
 
         Finally
-            If fError IsNot Nothing Then fError.Close()
-            If fOutput1 IsNot Nothing Then fOutput1.Close()
-            If fOutput2 IsNot Nothing Then fOutput2.Close()
-            If fOutput3 IsNot Nothing Then fOutput3.Close()
-            If fOutput4 IsNot Nothing Then fOutput4.Close()
-            If fOutput5 IsNot Nothing Then fOutput5.Close()
+            ChiudiStream(fError, fOutput1, fOutput2, fOutput3, fOutput4, fOutput5)
         End Try
 
     End Sub
