@@ -228,6 +228,8 @@ Partial Public Class frmEsploraGestionaleTarsu
         If grdRDIntestatari.Rows.Count > 0 Then grdRDIntestatari.Rows(0).Selected = True
     End Sub
     Public Sub ImmobileIntestatariSettaGriglia()
+        ' Guard for the unbound case left by the early exit in ImmobileScaricaDatiIntestatari.
+        If grdRDIntestatari.Columns.Count = 0 Then Exit Sub
         With grdRDIntestatari
             .Columns("CodiceContribuente").Visible = False
             .Columns("CodiceFiscale").HeaderText = "Cod.Fiscale"
@@ -289,16 +291,21 @@ Partial Public Class frmEsploraGestionaleTarsu
     ''' change, so after a double-click the titles show row counts instead of connection state.
     ''' </summary>
     Private Sub grdRDDenunceImmobili_CellDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles grdRDDenunceImmobili.CellDoubleClick
-        CaricamentoMostra()
-        ImmobileScaricaDatiIntestatari()
-        ImmobileIntestatariSettaGriglia()
-        ImmobileScaricaDatiDocfa()
-        ImmobileDatiDocfaSettaGriglia()
-        ImmobileScaricaDatiDatiMetrici()
-        ImmobileDatiMetriciSettaGriglia()
-        ImmobileScaricaDatiCatasto()
-        ImmobileCatastoSettaGriglia()
-        CaricamentoNascondi()
+        Try
+            CaricamentoMostra()
+            ImmobileScaricaDatiIntestatari()
+            ImmobileIntestatariSettaGriglia()
+            ImmobileScaricaDatiDocfa()
+            ImmobileDatiDocfaSettaGriglia()
+            ImmobileScaricaDatiDatiMetrici()
+            ImmobileDatiMetriciSettaGriglia()
+            ImmobileScaricaDatiCatasto()
+            ImmobileCatastoSettaGriglia()
+            CaricamentoNascondi()
+        Catch ex As Exception
+            CaricamentoNascondi()
+            MessageBox.Show(ex.Message, "Errore", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
     End Sub
 
     Public Sub ImmobileScaricaDatiDocfa()

@@ -146,19 +146,24 @@ Partial Public Class frmEsploraGestionaleTarsu
     ''' <summary>
     ''' Each load is followed by the formatting of the same grid, because the named columns exist
     ''' only after the fill. A grid whose formatting step names a column absent from its result gets
-    ''' Nothing from Columns(name), and the assignment throws.
+    ''' Nothing from Columns(name), and the assignment throws; the Catch reports it.
     ''' </summary>
     Private Sub grdRIIntestatari_CellDoubleClick(sender As System.Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles grdRIIntestatari.CellDoubleClick
-        Me.CaricamentoMostra()
-        Me.IntestatarioScaricaDatiDenunceImmobili()
-        Me.IntestatarioDenunceImmobiliSettaGriglia()
-        Me.IntestatarioScaricaDatiDocfa()
-        Me.IntestatarioDatiDocfaSettaGriglia()
-        Me.IntestatarioScaricaDatiDatiMetrici()
-        Me.IntestatarioDatiMetriciSettaGriglia()
-        Me.IntestatarioScaricaDatiCatasto()
-        Me.IntestatarioCatastoSettaGriglia()
-        Me.CaricamentoNascondi()
+        Try
+            Me.CaricamentoMostra()
+            Me.IntestatarioScaricaDatiDenunceImmobili()
+            Me.IntestatarioDenunceImmobiliSettaGriglia()
+            Me.IntestatarioScaricaDatiDocfa()
+            Me.IntestatarioDatiDocfaSettaGriglia()
+            Me.IntestatarioScaricaDatiDatiMetrici()
+            Me.IntestatarioDatiMetriciSettaGriglia()
+            Me.IntestatarioScaricaDatiCatasto()
+            Me.IntestatarioCatastoSettaGriglia()
+            Me.CaricamentoNascondi()
+        Catch ex As Exception
+            Me.CaricamentoNascondi()
+            MessageBox.Show(ex.Message, "Errore", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
     End Sub
 
     Public Sub IntestatarioScaricaDatiDocfa()

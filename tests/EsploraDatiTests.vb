@@ -55,9 +55,10 @@ Public Class EsploraDatiTests
         Return frm
     End Function
 
-    ''' <summary>A double-click on a row, as the user does it.</summary>
-    Private Shared Sub DoppioClick(ByVal grd As DataGridView, ByVal riga As Integer)
-        grd.Rows(riga).Selected = True
+    ''' <summary>A double-click on a row, as the user does it, or with seleziona False one that leaves no
+    ''' row selected, as on the header after the selection was cleared.</summary>
+    Private Shared Sub DoppioClick(ByVal grd As DataGridView, ByVal riga As Integer, Optional ByVal seleziona As Boolean = True)
+        If seleziona Then grd.Rows(riga).Selected = True
         GetType(DataGridView).GetMethod("OnCellDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grd, {New DataGridViewCellEventArgs(1, riga)})
     End Sub
 
@@ -298,6 +299,20 @@ Public Class EsploraDatiTests
             ' Uiu and CAT_Titolarita hold rows the stored counts (0) do not know.
             Assert.True(frm.lblNonSincronizzato.Visible)
             Assert.False(frm.lblSincronizzato.Visible)
+            ' A detail search that fails on a double-click is reported, and the panel is hidden.
+            frm.btnRICerca.PerformClick()
+            Dichiarazioni.DBDocfa.ExecQry("DROP TABLE DocfaIndicizzazione")
+            Assert.Single(Messaggi(Sub() DoppioClick(frm.grdRIIntestatari, 0)))
+            Assert.False(frm.pnlCaricamento.Visible)
+            frm.tabcGestionaleTarsu.SelectedTab = frm.tabImmobile
+            frm.btnRDCerca.PerformClick()
+            Assert.Single(Messaggi(Sub() DoppioClick(frm.grdRDDenunceImmobili, 0)))
+            Assert.False(frm.pnlCaricamento.Visible)
+            ' A double-click on the header with no row selected loads nothing and reports nothing.
+            frm.grdRDDenunceImmobili.ClearSelection()
+            Assert.Empty(Messaggi(Sub() DoppioClick(frm.grdRDDenunceImmobili, 0, False)))
+            Assert.Null(frm.grdRDIntestatari.DataSource)
+            frm.tabcGestionaleTarsu.SelectedTab = frm.tabRicercaIntestatario
             Dichiarazioni.DB.ExecQry("DROP TABLE comuni")
             Dim msg = Messaggi(Sub() frm.btnRICerca.PerformClick())
             Assert.Contains("comuni", Assert.Single(msg))
