@@ -509,6 +509,7 @@ Public Class InfoField
         Dim [aS] As String()
         Select Case TipoDato
             Case Tipo.Alfanumerico, Tipo.AlfanumericoRimuoviZeroSpazioFinale, Tipo.AlfanumericoRimuoviSpazioCentraleSuperiore2Caratteri, Tipo.AlfanumericoRimuoviPrefissoSuffisso
+                If RimuoviZeroIniziali Then res = RimuoviZeroIniziale(res, -1)
                 If PadChar <> "" And res <> "" Then
                     ' PadLeftLenght is read whenever PadChar is set, so it must not be Nothing
                     ' then. The first length that is at least the current length is used, and only
@@ -523,9 +524,8 @@ Public Class InfoField
                     Next
                 End If
 
-                ' Padding runs before this step and the cleanup steps below, so they see the
-                ' padded value.
-                If RimuoviZeroIniziali Then res = RimuoviZeroIniziale(res, -1)
+                ' Zero removal runs before the padding, so the padding stays; the cleanup steps
+                ' below see the padded value.
                 If TipoDato = Tipo.AlfanumericoRimuoviZeroSpazioFinale Then
                     res = RimuoviZeroSpazioFinale(res)
                 End If

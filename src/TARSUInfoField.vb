@@ -408,6 +408,7 @@ Public Class TARSUInfoField
     Select Case Me.TipoDato
       Case Tipo.Alfanumerico, Tipo.AlfanumericoRimuoviZeroSpazioFinale, Tipo.AlfanumericoRimuoviSpazioCentraleSuperiore2Caratteri, Tipo.AlfanumericoRimuoviPrefissoSuffisso
 
+        If (Me.RimuoviZeroIniziali) Then valore = Fn.RimuoviZeroIniziale(valore, -1)
         If (PadChar <> "") And (valore <> "") Then
           ' Takes the first length in PadLeftLenght that the value fits, so the lengths should be
           ' in ascending order. With {5, 8} and PadChar "0", "123" gives "00123" and "123456"
@@ -422,7 +423,6 @@ Public Class TARSUInfoField
         End If
 
 
-        If (Me.RimuoviZeroIniziali) Then valore = Fn.RimuoviZeroIniziale(valore, -1)
         If (Me.TipoDato = Tipo.AlfanumericoRimuoviZeroSpazioFinale) Then
           valore = Fn.RimuoviZeroSpazioFinale(valore)
         End If

@@ -35,6 +35,8 @@ Public Class ImportGestionaleTests
         Assert.Equal("2020-01-15|120.5|R1", Valore("Tares", "SELECT DataDenuncia || '|' || SuperficieDichiarata || '|' || TipoEsenzioneRiduzione FROM ENT_TARSUDenunce WHERE NumeroDenuncia=1"))
         Assert.Equal("12|345|2", Valore("Tares", "SELECT FoglioCatastale || '|' || NumeroMappaleCatastale || '|' || SubalternoCatastale FROM ENT_TARSUOggetti WHERE CodiceOggetto=1"))
         Assert.Equal("ALFA SRL|01234567890|1272", Valore("Tares", "SELECT RagioneSociale || '|' || PartitaIVA || '|' || ComuneIstat FROM ENT_TARSUAnagraficheContribuenti WHERE CodiceContribuente=2"))
+        ' A code padded with zeros keeps them, though the field drops leading zeros by default.
+        Assert.Equal("'00123'", New TARSUInfoField("Codice", TARSUInfoField.Tipo.Alfanumerico, 0, 0, True, Nothing, "0", {5, 8}).FormattaValoreDB("0123"))
 
         ' The summary counts the register; EliminaDati empties it.
         Dim riepilogo = TARSUGestionale.OttieniRiepilogoDati()
@@ -89,6 +91,7 @@ Public Class ImportGestionaleTests
         Assert.Equal("GAMMA SRL|01234567890|01234567890|1272", Valore("Tares", "SELECT RagioneSociale || '|' || CodiceFiscale || '|' || PartitaIVA || '|' || ComuneIstat FROM ENT_TARSUAnagraficheContribuenti WHERE CodiceContribuente=2"))
         Assert.Equal("2024|1|85.0|VIA ROMA|12|345|2", Valore("Tares", "SELECT d.AnnoDenuncia || '|' || d.CodiceContribuenteTARSU || '|' || d.SuperficieDichiarata || '|' || o.DescrizioneVia || '|' || o.FoglioCatastale || '|' || o.NumeroMappaleCatastale || '|' || o.SubalternoCatastale FROM ENT_TARSUDenunce d INNER JOIN ENT_TARSUOggetti o ON d.CodiceOggetto=o.CodiceOggetto WHERE d.NumeroDenuncia=1"))
         Assert.Equal("2", Valore("Tares", "SELECT CodiceContribuenteTARSU FROM ENT_TARSUDenunce WHERE NumeroDenuncia=3"))
+        Assert.Equal("'00123'", New InfoField("Codice", InfoField.Tipo.Alfanumerico, 0, 0, True, Nothing, "0", {5, 8}).FormattaValoreDB("0123"))
 
         ' A tax of five cents keeps one digit once the zeros go, and the file still goes in.
         Dim centesimi = Path.Combine(Ambiente.Cartella, "centesimi.txt")
