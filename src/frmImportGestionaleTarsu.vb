@@ -94,7 +94,8 @@ Public Class frmImportGestionaleTarsu
 
         'Carica in BackgroundWorker 
         'all'interno del progress viene messaggio.
-        bckImport.RunWorkerAsync()
+        ' The worker gets the separator and the paths as its argument, since it may not read the text boxes.
+        bckImport.RunWorkerAsync(New String() {Me.txtSeparatoreCampi.Text, Me.txtFileLog.Text, Me.txtPathTARSUDenunce.Text, Me.txtPathTARSUOggetti.Text, Me.txtPathTARSUContribuenti.Text})
 
         ' The cancel button sits at the same position as the start button, so the two are swapped.
         ' Hiding the start button keeps RunWorkerAsync from being called while the worker is busy.
@@ -122,8 +123,8 @@ Public Class frmImportGestionaleTarsu
         Try
             ' TracciatoSeparatore is Shared, so it applies to every TARSUGestionale instance. It
             ' must be set before ImportaDati so the files are split on the chosen separator.
-            TARSUGestionale.TracciatoSeparatore = Me.txtSeparatoreCampi.Text
-            Me.myTarsuGestionale.ImportaDati(Me.txtFileLog.Text, Me.txtPathTARSUDenunce.Text, Me.txtPathTARSUOggetti.Text, Me.txtPathTARSUContribuenti.Text)
+            TARSUGestionale.TracciatoSeparatore = e.Argument(0)
+            Me.myTarsuGestionale.ImportaDati(e.Argument(1), e.Argument(2), e.Argument(3), e.Argument(4))
 
             ' The result is always a two-element array, {success, message}. RunWorkerCompleted
             ' reads both elements by position.
