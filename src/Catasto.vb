@@ -27,7 +27,12 @@ Public Class Catasto
 
 #Region "Tracciato Record File Catasto"
     'Costanti di importazione del file catasto  ---------------------------------------------
-    Public Const PasswordDB As String = "<password>"
+    ' Read from the settings (Password.Catasto), not written into the program.
+    Public Shared ReadOnly Property PasswordDB As String
+        Get
+            Return LicenseManager.ProductSettings.Current.GetProductInfo(LicenseManager.ProductInfo.ProductType.Catasto).DatabasePassword
+        End Get
+    End Property
     Private Const TIPO_SOGGETTO_PERSONA_FISICA As String = "P"
     Private Const TIPO_SOGGETTO_PERSONA_GIURIDICA As String = "G"
 

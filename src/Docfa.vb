@@ -7,7 +7,12 @@ Imports LicenseManager
 ''' </summary>
 Public Class Docfa
     Const PATH_CONVERTER_PDF As String = "PDFConverter"
-    Public Const PasswordDB As String = "DB_PASSWORD_PLACEHOLDER"
+    ' Read from the settings (Password.Docfa), not written into the program.
+    Public Shared ReadOnly Property PasswordDB As String
+        Get
+            Return LicenseManager.ProductSettings.Current.GetProductInfo(LicenseManager.ProductInfo.ProductType.Docfa).DatabasePassword
+        End Get
+    End Property
 
     Public Shared ReadOnly Property PathConverterPdf
         Get

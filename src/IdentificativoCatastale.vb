@@ -1,5 +1,10 @@
 Public Class Gallarex
-    Public Const PasswordDB As String = "<db-password>"
+    ' Read from the settings (Password.Gallarex), not written into the program.
+    Public Shared ReadOnly Property PasswordDB As String
+        Get
+            Return LicenseManager.ProductSettings.Current.GetProductInfo(LicenseManager.ProductInfo.ProductType.Gallarex).DatabasePassword
+        End Get
+    End Property
 End Class
 Public Class IdentificativoCatastale
     Public Property Sezione As String

@@ -3,7 +3,12 @@ Imports Orm.Utils
 Imports ormdb=Orm.Data.OrmDb
 
 Public Class Tarsu
-    Public Const PasswordDB As String = "DB_PASSWORD_PLACEHOLDER"
+    ' Read from the settings (Password.Tarsu), not written into the program.
+    Public Shared ReadOnly Property PasswordDB As String
+        Get
+            Return LicenseManager.ProductSettings.Current.GetProductInfo(LicenseManager.ProductInfo.ProductType.Tarsu).DatabasePassword
+        End Get
+    End Property
 
     Public Function FabbricatiConteggio() As Integer
         Dim qry As String
